@@ -1,0 +1,39 @@
+Module TreeSupport
+
+    ''' <summary>
+    ''' Returns True when a child's name matches. A group with no children returns False.
+    ''' </summary>
+    Friend Function IsNodeUnique(ByVal GroupNode As zNode, ByVal name As String) As Boolean
+        ' GroupNode must not be Nothing, because Count is read before the Nothing check.
+        If GroupNode.Nodes.Count <= 0 Then Return False
+        If GroupNode Is Nothing Then Return False
+        If name Is Nothing Then Return False
+
+        Dim nodeText As String = ""
+        Dim pos As Integer = 0
+
+        Dim isUnique As Boolean = False
+
+        For Each n As zNode In GroupNode.Nodes
+            nodeText = n.Text.ToString.Trim
+            pos = nodeText.IndexOf("(", StringComparison.OrdinalIgnoreCase)
+            If pos > 0 Then
+                ' For example, "SRV (12)" gives pos 4 and the name "SRV". Nodes without "(" are
+                ' searched as subgroups.
+                nodeText = n.Text.Substring(0, pos - 1).Trim
+                If String.Equals(nodeText, name, StringComparison.OrdinalIgnoreCase) = True Then
+                    isUnique = True
+                    Return isUnique
+                End If
+            Else
+                If IsNodeUnique(n, name) Then
+                    isUnique = True
+                    Return isUnique
+                End If
+            End If
+        Next
+
+        Return isUnique
+    End Function
+
+End Module
