@@ -1,0 +1,1 @@
+SELECT @@CPU_BUSY * 100.0 / (@@CPU_BUSY + @@IO_BUSY + @@IDLE) AS cpu

@@ -1,0 +1,1 @@
+SELECT CAST(SERVERPROPERTY('ProductVersion') AS nvarchar(128)) AS version
