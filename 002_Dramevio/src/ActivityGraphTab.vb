@@ -26,7 +26,7 @@ Public Class ActivityGraphTab
     Private iMem As Long
     Private iCPU As Long
 
-    Private WithEvents mBkWorkerEx As New Dramevio.AlveDex.Threading.BackgroundWorkerEx ' Background Worker
+    Private WithEvents mBkWorkerEx As New Dramevio.ISpySQL.Threading.BackgroundWorkerEx ' Background Worker
 
     Private GraphPoint As Single  'NOTE: USED TO STORE RSLT FROM FUNCTION 'GetFinalValue' in BACKGROUNDWORKER
     Private sServer As String
@@ -261,7 +261,7 @@ Public Class ActivityGraphTab
             ' Assigning a WithEvents field rewires the Handles methods to the new instance, so
             ' DoWork and RunWorkerCompleted still fire for a recreated worker.
             If mBkWorkerEx Is Nothing Then
-                mBkWorkerEx = New AlveDex.Threading.BackgroundWorkerEx
+                mBkWorkerEx = New ISpySQL.Threading.BackgroundWorkerEx
                 mBkWorkerEx.WorkerReportsProgress = True
                 mBkWorkerEx.WorkerSupportsCancellation = True
             End If

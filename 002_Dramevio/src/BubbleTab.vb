@@ -52,6 +52,76 @@ Partial Public Class BubbleTab
     Friend WithEvents khgBubble As KryptonHeaderGroup
     Friend WithEvents bsBubble As ButtonSpecHeaderGroup
 
+    Public Sub New(ByVal TabName As String, ByVal tag As String, ByVal s As String, ByVal sConnectionString As String, ByVal RefreshRate As Integer, ByVal FromSavedLayout As Boolean)
+        MyBase.New()
+        InitializeComponent()
+        Me.sConnectionString = FixAppConnectionName(sConnectionString)
+        TheConnectionStr = Me.sConnectionString
+        ServerName = s
+        mServer = s
+        Me.Tag = tag
+        ' A restored layout keeps its saved rate; MinValue is set after GetRefreshRate has read the override.
+        If Not FromSavedLayout Then RefreshRate = GetRefreshRate("BG")
+        ToolStripNum1.MinValue = OverrideRefreshVal
+        ToolStripNum1.Value = RefreshRate
+        Timer1.Interval = ToolStripNum1.Value * 1000
+        mBkWorkerEx = New BackgroundWorkerEx
+        mBkWorkerEx.WorkerReportsProgress = True
+        mBkWorkerEx.WorkerSupportsCancellation = True
+        ds = New DataSet
+        CreateTable()
+        cGreen = Color.LimeGreen : cLtBlue = Color.RoyalBlue : cRed = Color.Red : cYellow = Color.Yellow : cUnknown = Color.Gray
+        lMode = LinearGradientMode.ForwardDiagonal
+        Ellipse1Brush = New LinearGradientBrush(New Rectangle(0, 0, 30, 30), Color.White, cGreen, lMode)
+        Ellipse1Pen = New Pen(Color.Gray)
+        _font = New Font("Arial", 8.25!, FontStyle.Bold)
+        ConnTypeDisplayCntl = New ConnectionTypeDisplay
+        ConnTypeDisplayCntl.Font = _font
+        khgBubble = New KryptonHeaderGroup
+        bsBubble = New ButtonSpecHeaderGroup
+        khgBubble.ButtonSpecs.Add(bsBubble)
+        khgBubble.ValuesPrimary.Image = Nothing
+        khgBubble.ValuesPrimary.Heading = TabName
+        khgBubble.HeaderStylePrimary = HeaderStyle.Secondary
+        khgBubble.ValuesSecondary.Heading = Legend
+        ' Fill-docked controls are added first so the docked ones beside them take their edge first.
+        khgBubble.Panel.Controls.Add(BubbleGraph)
+        khgBubble.Panel.Controls.Add(ConnTypeDisplayCntl)
+        ConnTypeDisplayCntl.Dock = DockStyle.Bottom
+        ConnTypeDisplayCntl.Height = 40
+        Me.Controls.Add(khgBubble)
+        khgBubble.Dock = DockStyle.Fill
+        Me.Controls.Add(ToolStrip1)
+        Me.TabText = s & "\" & TabName
+        tabTextTitle = Me.TabText
+        AddHandler Me.Load, AddressOf BubbleTab_Load
+        AddHandler Me.Closing, AddressOf BubbleTab_Closing
+        AddHandler Me.Resize, AddressOf BubbleTab_Resize
+    End Sub
+
+    ''' <summary>
+    ''' Draws one shaded bubble per row of table at its mL, mT position, coloured by BubbleType.
+    ''' </summary>
+    Private Sub BubbleGraph_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles BubbleGraph.Paint
+        If table Is Nothing OrElse Not CanDraw(BubbleGraph.ClientRectangle) Then Exit Sub
+        e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
+        For Each dr As DataRow In table.Rows
+            Dim c As Color = cUnknown
+            Select Case CInt(dr("BubbleType"))
+                Case 0 : c = cGreen
+                Case 1 : c = cLtBlue
+                Case 2 : c = cRed
+                Case 3 : c = cYellow
+            End Select
+            Ellipse1 = New Rectangle(CInt(dr("mL")), CInt(dr("mT")), 30, 30)
+            Ellipse1Brush.ResetTransform()
+            Ellipse1Brush.TranslateTransform(Ellipse1.X, Ellipse1.Y)
+            Ellipse1Brush.LinearColors = New Color() {Color.White, c}
+            e.Graphics.FillEllipse(Ellipse1Brush, Ellipse1)
+            e.Graphics.DrawEllipse(Ellipse1Pen, Ellipse1)
+        Next
+    End Sub
+
 #Region " Thread Management "
 
     Private WithEvents mBkWorkerEx As BackgroundWorkerEx
@@ -427,7 +497,7 @@ Partial Public Class BubbleTab
             ' blnPaused tracks the timer after each toggle so that a rate change does not resume
             ' polling.
             blnPaused = Not Timer1.Enabled
-            tbPause.Image = Image.FromFile(sAppPAth & "\images\servicerunning.ico")
+            tbPause.Image = Image.FromFile(sAppPAth & "/images/servicerunning.ico")
             tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim
             Me.Text = Me.TabText
@@ -438,7 +508,7 @@ Partial Public Class BubbleTab
             Timer1.Enabled = True
             blnPaused = Not Timer1.Enabled
             Timer1.Start()
-            tbPause.Image = Image.FromFile(sAppPAth & "\images\servicepaused.ico")
+            tbPause.Image = Image.FromFile(sAppPAth & "/images/servicepaused.ico")
             tbPause.ToolTipText = "Pause"
             Me.Text = Me.TabText
             mStartTime = Now

@@ -270,7 +270,7 @@ ByVal Text As String)
             Dim img1 As Image
             ' Image.FromFile throws if the icon file is missing from the images folder under the
             ' application path.
-            img1 = Bitmap.FromFile(sAppPAth & "\images\servicerunning.ico")
+            img1 = Bitmap.FromFile(sAppPAth & "/images/servicerunning.ico")
             Me.tbPause.Image = img1
             Me.tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim
@@ -294,7 +294,7 @@ ByVal Text As String)
                 Me.blnPaused = Not Me.Timer1.Enabled
                 Me.Timer1.Start()
                 Dim img1 As Image
-                img1 = Bitmap.FromFile(sAppPAth & "\images\servicepaused.ico")
+                img1 = Bitmap.FromFile(sAppPAth & "/images/servicepaused.ico")
                 Me.tbPause.Image = img1
                 Me.tbPause.ToolTipText = "Pause"
                 Me.Text = Me.TabText

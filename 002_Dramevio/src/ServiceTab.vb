@@ -83,7 +83,7 @@ Public Class ServiceTab
             Timer1.Enabled = False
             ' blnPaused mirrors the disabled timer so the rate handler leaves it stopped.
             blnPaused = Not (Timer1.Enabled)
-            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "\images\servicerunning.ico")
+            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicerunning.ico")
             Me.tbPause.ToolTipText = "Start"
 
             Me.TabText = Me.TabText
@@ -96,7 +96,7 @@ Public Class ServiceTab
                 Timer1.Enabled = True
                 blnPaused = Not (Timer1.Enabled)
                 Timer1.Start()
-                Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "\images\servicepaused.ico")
+                Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicepaused.ico")
                 Me.tbPause.ToolTipText = "Pause"
                 Me.Text = Me.TabText
                 Me.tbMessage.Text = "Please Wait..."
@@ -218,7 +218,7 @@ Public Class ServiceTab
             ' This leaves the same state as the pause button, so the next click on it resumes.
             blnPaused = Not (Timer1.Enabled)
 
-            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "\images\servicerunning.ico")
+            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicerunning.ico")
             Me.tbPause.ToolTipText = "Start"
             tbPause.Invalidate()
             Me.TabText = Me.TabText

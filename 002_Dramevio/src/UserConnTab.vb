@@ -1133,7 +1133,7 @@ Public Class UserConnTab
             tmrScan.Enabled = False
             blnPaused = Not tmrScan.Enabled
             Dim imgRunning As Image
-            imgRunning = Image.FromFile(sAppPAth & "\images\servicerunning.ico")
+            imgRunning = Image.FromFile(sAppPAth & "/images/servicerunning.ico")
             tbPause.Image = imgRunning
             tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim()
@@ -1147,7 +1147,7 @@ Public Class UserConnTab
             tmrScan.Start()
 
             Dim imgPaused As Image
-            imgPaused = Image.FromFile(sAppPAth & "\images\servicepaused.ico")
+            imgPaused = Image.FromFile(sAppPAth & "/images/servicepaused.ico")
             tbPause.Image = imgPaused
             tbPause.ToolTipText = "Pause"
             Me.Text = Me.TabText

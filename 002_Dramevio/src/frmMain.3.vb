@@ -518,11 +518,11 @@ Private Shared Function BuildConnString(ByVal servername As String, ByVal loginT
   Dim ConStr As String = String.Empty
 
   If loginType Then 'winAuth
-    ConStr = "Data Source=[~6];Initial Catalog=master;Application Name=" & Common.AppConnName & ";Trusted_Connection=yes;Asynchronous Processing=True"
+    ConStr = "Data Source=[~6];Initial Catalog=master;Application Name=" & Common.AppConnName & ";Trusted_Connection=yes"
     ConStr = ConStr.Replace(Common.STR_6, servername)
 
   Else
-    ConStr = "Password=???;Persist Security Info=False;User ID=[~7];Initial Catalog=master;Application Name=" & Common.AppConnName & ";Data Source=[~6];Asynchronous Processing=True"
+    ConStr = "Password=???;Persist Security Info=False;User ID=[~7];Initial Catalog=master;Application Name=" & Common.AppConnName & ";Data Source=[~6]"
     ConStr = ConStr.Replace(Common.STR_6, servername)
     ConStr = ConStr.Replace(Common.STR_7, login)
     ConStr = ConStr.Replace(Common.STR_QuestionMarks, pwd)
