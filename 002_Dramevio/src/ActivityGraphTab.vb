@@ -251,7 +251,7 @@ Public Class ActivityGraphTab
 
             ' The icon is loaded from the images folder under sAppPAth on each click. FromFile
             ' throws if the file is missing.
-            Dim runPic As Image = System.Drawing.Image.FromFile(sAppPAth & "\images\servicerunning.ico")
+            Dim runPic As Image = System.Drawing.Image.FromFile(sAppPAth & "/images/servicerunning.ico")
             tbPause.Image = runPic
             tbPause.ToolTipText = "Start"
             tbMessage.Text = "Paused"
@@ -269,7 +269,7 @@ Public Class ActivityGraphTab
             blnPaused = Not tmrGraph.Enabled
             tmrGraph.Start()
 
-            Dim pausePic As Image = System.Drawing.Image.FromFile(sAppPAth & "\images\servicepaused.ico")
+            Dim pausePic As Image = System.Drawing.Image.FromFile(sAppPAth & "/images/servicepaused.ico")
             tbPause.Image = pausePic
             tbPause.ToolTipText = "Pause"
             tbMessage.Text = "Please Wait..."

@@ -424,10 +424,12 @@ Namespace TD.SandDock
       End Get
     End Property
 
+    ' Tabs as wide as their bold text, cut to what is left of the strip.
     Private Function TabRects() As List(Of Rectangle)
-      Dim r As New List(Of Rectangle), x = 2
+      If bold Is Nothing OrElse bold.Size <> Font.Size Then bold = New Font(Font, FontStyle.Bold)
+      Dim r As New List(Of Rectangle), x = 2, room = Width - If(ButtonRect.IsEmpty, 2, 22)
       For Each d In v.G.L
-        Dim w = TextRenderer.MeasureText(d.TabText, Font).Width + 14
+        Dim w = Math.Min(TextRenderer.MeasureText(d.TabText, bold).Width + 10, Math.Max(30, room - x))
         r.Add(New Rectangle(x, 3, w, Height - 3))
         x += w + 1
       Next
@@ -442,7 +444,6 @@ Namespace TD.SandDock
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
       Dim gr = e.Graphics, rs = TabRects()
-      If bold Is Nothing OrElse bold.Size <> Font.Size Then bold = New Font(Font, FontStyle.Bold)
       gr.Clear(SystemColors.Control)
       gr.DrawLine(SystemPens.ControlDark, 0, Height - 1, Width, Height - 1)
       For i = 0 To rs.Count - 1
@@ -451,7 +452,7 @@ Namespace TD.SandDock
           gr.FillRectangle(b, r)
         End Using
         gr.DrawRectangle(SystemPens.ControlDark, r.X, r.Y, r.Width, r.Height - If(sel, 0, 1))
-        TextRenderer.DrawText(gr, d.TabText, If(sel, bold, Font), r, SystemColors.ControlText, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+        TextRenderer.DrawText(gr, d.TabText, If(sel, bold, Font), New Rectangle(r.X + 4, r.Y, r.Width - 6, r.Height), SystemColors.ControlText, TextFormatFlags.VerticalCenter Or TextFormatFlags.SingleLine Or TextFormatFlags.EndEllipsis)
       Next
       Dim br = ButtonRect()
       If Not br.IsEmpty Then
