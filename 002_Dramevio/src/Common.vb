@@ -912,6 +912,9 @@ Module Common
             mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
         Catch ex2 As System.IO.IOException
             mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+        Catch ex3 As System.ComponentModel.Win32Exception
+            ' No program opens the file (no browser on the machine); the report stays in tempbin.
+            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
         End Try
     End Sub
 
@@ -1227,7 +1230,7 @@ Module Common
                 ' AppConnName is filled by ReadRegSetParams, which must run before this. When the
                 ' name already matches, the loop goes on and the string is returned as given.
                 If String.Compare(appName, AppConnName, StringComparison.OrdinalIgnoreCase) <> 0 Then
-                    connStringResult = Regex.Replace(connStr, appName, AppConnName, regOptions)
+                    connStringResult = Regex.Replace(connStr, Regex.Escape(appName), AppConnName, regOptions)
                     Exit For
                 End If
             End If

@@ -300,6 +300,11 @@ Public Class UserConnTab
 
             ' Update the grid with the data.
             GridBindingSource.DataSource = SuperTable
+            ' Mono's grid makes no columns for a binding source that had no list when the grid was
+            ' bound, so the grid is bound again once the first table has columns.
+            If kDataGridView.ColumnCount = 0 Then kDataGridView.DataSource = Nothing : kDataGridView.DataSource = GridBindingSource
+            ' Mono's BindingSource keeps the filter but not the sort on a new list, so the sort is set again.
+            GridBindingSource.Sort = GridBindingSource.Sort
             ' Notify the user that the grid contains new data.
             DisplayStatus("Last Scan Complete")
         Catch exBadReader As Exception
@@ -539,15 +544,16 @@ Public Class UserConnTab
             If spid Is Nothing OrElse spid.Length = 0 Then
                 Return String.Empty
             End If
-            Dim Host As String = kDataGridView.Item("host", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim db As String = kDataGridView.Item("db", kDataGridView.CurrentRow.Index).Value.ToString()
+            ' Mono matches column names case-sensitively, so they are spelt as UserConnGrid.sql returns them.
+            Dim Host As String = kDataGridView.Item("Host", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim db As String = kDataGridView.Item("DB", kDataGridView.CurrentRow.Index).Value.ToString()
             Dim Program As String = kDataGridView.Item("Program", kDataGridView.CurrentRow.Index).Value.ToString()
             Dim MinsConnected As String = kDataGridView.Item("Minutes", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim sLogin As String = kDataGridView.Item("login", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim cpu As String = kDataGridView.Item("cpu", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim memory As String = kDataGridView.Item("memory", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim io As String = kDataGridView.Item("io", kDataGridView.CurrentRow.Index).Value.ToString()
-            Dim pagecache As String = kDataGridView.Item("pages", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim sLogin As String = kDataGridView.Item("Login", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim cpu As String = kDataGridView.Item("CPU", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim memory As String = kDataGridView.Item("Memory", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim io As String = kDataGridView.Item("IO", kDataGridView.CurrentRow.Index).Value.ToString()
+            Dim pagecache As String = kDataGridView.Item("Pages", kDataGridView.CurrentRow.Index).Value.ToString()
 
             ' Counters formatted with a comma decimal separator are mapped to plain zero before
             ' the numeric checks.
@@ -890,7 +896,7 @@ Public Class UserConnTab
             If kDataGridView.RowCount > 0 Then
 
                 If blnCol Then
-                    blnCol = False
+                    SetColInfo()
                 End If
             End If
         Catch ex As Exception

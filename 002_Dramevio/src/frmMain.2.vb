@@ -74,9 +74,9 @@ Partial Public Class frmMain
         Finally
             System.Windows.Forms.Cursor.Current = Cursors.Default
             Panel0.Text = "Ready..."
-            ' Runs even after a failed load. The combo box must hold at least five items, or this
-            ' throws out of the Load handler.
-            ToolStripComboBox1.SelectedIndex = 4
+            ' Runs even after a failed load. Shows the palette applied above, or item 4
+            ' ("Professional - System") when its name is not in the list (at least five items).
+            ToolStripComboBox1.SelectedIndex = If(ToolStripComboBox1.Items.Contains(sPaletteString), ToolStripComboBox1.Items.IndexOf(sPaletteString), 4)
         End Try
 
     End Sub
@@ -498,7 +498,7 @@ Partial Public Class frmMain
                     Exit Sub
                 End If
 
-                XTree.SelectedNode = CType(nSelectedNode.Clone, zNode)
+                XTree.SelectedNode = nSelectedNode
 
                 ' Only "ss" nodes get the reports menu. Other node types show nothing.
                 If CType(XTree.SelectedNode, zNode).Tag.ToString.Equals("ss") Then

@@ -219,6 +219,7 @@ Partial Public Class frmMain
     'Windows Service Monitor
     Private Sub SQLServiceMonitorToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SQLServiceMonitorToolStripMenuItem.Click
         ' The Start item is disabled when ServiceMonitor.txt is not in the application folder.
+        'REM_SVC StartMonitoringToolStripMenuItem.Enabled = True
         If Not File.Exists(My.Application.Info.DirectoryPath & "\ServiceMonitor.txt") Then
             StartMonitoringToolStripMenuItem.Enabled = False
         End If
@@ -448,7 +449,7 @@ Partial Public Class frmMain
 
         ' Both the schema and the data file are required. The schema is read first so RefreshRate
         ' loads as Int32 and not as text.
-        If Not File.Exists(My.Application.Info.DirectoryPath & "\res\savedlayout.XSD") OrElse _
+        If Not File.Exists(My.Application.Info.DirectoryPath & "\res\savedlayout.xsd") OrElse _
         Not File.Exists(My.Application.Info.DirectoryPath & "\res\savedlayout.xml") Then
             MessageBox.Show("No saved layout files found", "Layout File Error", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
             returnVal = False
