@@ -219,7 +219,7 @@ Partial Public Class frmMain
     'Windows Service Monitor
     Private Sub SQLServiceMonitorToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SQLServiceMonitorToolStripMenuItem.Click
         ' The Start item is disabled when ServiceMonitor.txt is not in the application folder.
-        'REM_SVC StartMonitoringToolStripMenuItem.Enabled = True
+        StartMonitoringToolStripMenuItem.Enabled = True
         If Not File.Exists(My.Application.Info.DirectoryPath & "\ServiceMonitor.txt") Then
             StartMonitoringToolStripMenuItem.Enabled = False
         End If
