@@ -293,8 +293,9 @@ Partial Public Class BubbleTab
             khgBubble.ValuesPrimary.Description = ElapsedTime(mFinishTime, mStartTime)
             ' This Finally block runs after success, error and cancel alike, so it is the one
             ' place that restarts polling; Timer1_Tick stops the timer before each run, so the
-            ' next interval is counted from when this run finished.
-            Timer1.Start()
+            ' next interval is counted from when this run finished. A manual reload while paused
+            ' leaves polling paused.
+            If Not blnPaused Then Timer1.Start()
             Me.Refresh()
             ForceGarbageCollection()
         End Try

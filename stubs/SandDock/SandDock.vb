@@ -392,6 +392,9 @@ Namespace TD.SandDock
       Controls.Add(Strip)
     End Sub
     Friend Sub Sync()
+      ' Under Mono a tab that already has a window, moved into a panel that has none yet, keeps its
+      ' window where it was (off screen) unless it is visible when the panel gets one: so make it first.
+      If Not Body.IsHandleCreated AndAlso G.L.Any(Function(d) d.IsHandleCreated) Then CreateHandle()
       For Each d In G.L
         d.Visible = d Is G.Selected
         d.Dock = DockStyle.Fill
