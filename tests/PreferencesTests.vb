@@ -33,22 +33,9 @@ Public Class PreferencesTests
         Microsoft.Win32.Registry.SetValue(Key, name, value)
     End Sub
 
-    Private Function OpenMain() As frmMain
-        Support.Answer(Of Dialog2)(DialogResult.OK, Sub(d) d.Close())
-        Dim main As New frmMain
-        main.Show()
-        Support.Pump(500)
-        Return main
-    End Function
-
-    Private Shared Sub CloseMain(main As frmMain)
-        Support.Invoke(main, "CloseAllTabsToolStripMenuItem_Click", main, EventArgs.Empty)
-        main.Close()
-    End Sub
-
     <Fact>
     Public Sub PreferencesAreWrittenAndANewTabUsesTheRateAndName()
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Support.Answer(Of frmReg)(DialogResult.OK,
                 Sub(f)
                     f.txtServer.Text = Support.SqlServer : f.txtUID.Text = Support.SqlLogin : f.txtPassword.Text = Support.SqlPassword
@@ -83,14 +70,14 @@ Public Class PreferencesTests
             Assert.Equal(7, tab.ToolStripNum1.Value)
             Assert.Equal(7000, tab.Timer1.Interval)
             Assert.Contains("Application Name=" & picked & ";", tab.TheConnectionStr)
-            CloseMain(main)
+            Support.CloseMain(main)
         End Using
     End Sub
 
     <Fact>
     Public Sub EachThemeRecoloursAndTheChosenOneIsBackAfterRestart()
         Dim colours As New List(Of Color)
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Assert.Equal("Professional - System", main.ToolStripComboBox1.Text)
             For i = 0 To 7
                 main.ToolStripComboBox1.SelectedIndex = i
@@ -103,7 +90,7 @@ Public Class PreferencesTests
             main.Close()
         End Using
         Assert.Equal("Office 2007 - Blue", Opt("layout"))
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Assert.Equal("Office 2007 - Blue", main.ToolStripComboBox1.Text)
             Assert.Equal(PaletteMode.Office2007Blue, CType(main.KryptonManager1.GlobalPalette, KryptonPalette).BasePaletteMode)
             main.ToolStripComboBox1.SelectedIndex = 4
@@ -120,7 +107,7 @@ Public Class PreferencesTests
         Try
             Process.Start("chmod", "+x " & viewer).WaitForExit()
             Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", viewer)
-            Using main = OpenMain()
+            Using main = Support.OpenMain()
                 Dim about As AboutBox = Nothing
                 Support.Answer(Of AboutBox)(DialogResult.OK,
                     Sub(a)

@@ -30,14 +30,6 @@ Public Class ServerListTests
         File.WriteAllText(listPath, safeNativeMethods.Encrypt(safeNativeMethods.KeyType.MachineKey, TreeViewDataAccess.SaveToHashTableTreeViewData(tree)), Text.Encoding.Unicode)
     End Sub
 
-    Private Function OpenMain() As frmMain
-        Support.Answer(Of Dialog2)(DialogResult.OK, Sub(d) d.Close())
-        Dim main As New frmMain
-        main.Show()
-        Support.Pump(500)
-        Return main
-    End Function
-
     ''' <summary>Server-tree menu -> Register SQL Server, with frmReg filled in and saved.</summary>
     Private Sub Register(main As frmMain, server As String, uid As String, pwd As String, Optional win As Boolean = False)
         Support.Answer(Of frmReg)(DialogResult.OK,
@@ -61,7 +53,7 @@ Public Class ServerListTests
 
     <Fact>
     Public Sub RegisterAddsTheServerWithItsMonitorsAndSavesTheList()
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Register(main, Support.SqlServer, Support.SqlLogin, Support.SqlPassword)
             Assert.Empty(Support.Messages)
             Dim server = CType(Servers(main)(0), zNode)
@@ -83,7 +75,7 @@ Public Class ServerListTests
     <Fact>
     Public Sub ReloadPutsTheSavedListBack()
         SeedList("SRV1", "SRV2")
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Servers(main)(0).Remove()
             Support.Invoke(main, "KryptonContextMenuItem1_Click", main, EventArgs.Empty)
             Assert.Equal({"SRV1 (9.0)", "SRV2 (9.0)"}, Servers(main).Cast(Of TreeNode).Select(Function(n) n.Text))
@@ -94,7 +86,7 @@ Public Class ServerListTests
     <Fact>
     Public Sub ServerMenuRefreshesCopiesAndRemovesTheRightClickedServer()
         SeedList("OTHER", Support.SqlServer)
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             RightClick(main, Servers(main)(1))
             main.RefreshConnectionInformationToolStripMenuItem.PerformClick()
             Assert.Matches(versionLabel, Servers(main)(1).Text)
@@ -125,12 +117,12 @@ Public Class ServerListTests
     <Fact>
     Public Sub ExitSavesTheListAndTheNextStartLoadsIt()
         SeedList("SRV1", Support.SqlServer)
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             File.Delete(listPath)
             main.mnuExit.PerformClick()
             Assert.True(File.Exists(listPath))
         End Using
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Assert.Equal({"SRV1 (9.0)", Support.SqlServer & " (9.0)"}, Servers(main).Cast(Of TreeNode).Select(Function(n) n.Text))
             Assert.Equal(conn, CType(Servers(main)(1), zNode).ConnectionString)
             main.Close()
@@ -142,7 +134,7 @@ Public Class ServerListTests
         SeedList(Support.SqlServer)
         Dim saved = File.ReadAllText(listPath, Text.Encoding.Unicode)
         Dim other = Support.SqlServer.Replace("127.0.0.1", "localhost")
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             For Each c In {({"", Support.SqlLogin, Support.SqlPassword, ""}, "Please provide a SQL Server!"),
                            ({other, "", "", ""}, "Please provide a login or use Windows Authorization"),
                            ({Support.SqlServer.ToUpperInvariant, Support.SqlLogin, Support.SqlPassword, ""}, "Server names must be unique"),
@@ -161,7 +153,7 @@ Public Class ServerListTests
     <Fact>
     Public Sub VersionLookupsGiveTheCodesRegistrationActsOn()
         Dim bad = conn.Replace(Support.SqlPassword, "wrong")
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Assert.Equal(10, Common.GetSQLVersion(conn))
             Assert.Equal(-200, Common.GetSQLVersion(bad))
             Assert.Equal(0, Common.GetSQLVersion(""))
@@ -216,7 +208,7 @@ Public Class ServerListTests
 
     <Fact>
     Public Sub TheListIsSavedEncryptedAndLoadsBackWithItsConnections()
-        Using main = OpenMain()
+        Using main = Support.OpenMain()
             Support.Invoke(main, "QuickSaveTreeList")
             Assert.False(File.Exists(listPath))
             Dim root As New zNode With {.Text = "SQL Servers", .Tag = "root", .ConnectionString = "--", .SQLServer = "--"}

@@ -14,10 +14,7 @@ Public Class StartTests
         IO.File.WriteAllText(path, safeNativeMethods.Encrypt(safeNativeMethods.KeyType.MachineKey,
                              TreeViewDataAccess.SaveToHashTableTreeViewData(saved)), Text.Encoding.Unicode)
         Try
-            Support.Answer(Of Dialog2)(DialogResult.OK, Sub(d) d.Close())
-            Using main As New frmMain
-                main.Show()
-                Support.Pump(500)
+            Using main = Support.OpenMain()
                 Assert.Equal("Ready...", main.Panel0.Text)
                 Dim server = CType(main.XTree.Nodes(0).Nodes(0), zNode)
                 Assert.Equal("SAVED1 (10.0.1600.22)", server.Text)

@@ -51,6 +51,21 @@ Friend Module Support
         Loop
     End Sub
 
+    ''' <summary>Opens the main window as the program does, the first-run dialog answered.</summary>
+    Friend Function OpenMain() As Dramevio.frmMain
+        Answer(Of Dramevio.Dialog2)(DialogResult.OK, Sub(d) d.Close())
+        Dim main As New Dramevio.frmMain
+        main.Show()
+        Pump(500)
+        Return main
+    End Function
+
+    ''' <summary>Closes every tab with File, Close All Tabs, then the main window.</summary>
+    Friend Sub CloseMain(main As Dramevio.frmMain)
+        Invoke(main, "CloseAllTabsToolStripMenuItem_Click", main, EventArgs.Empty)
+        main.Close()
+    End Sub
+
     ''' <summary>Calls a handler or method of the program that is not visible from here.</summary>
     Friend Function Invoke(target As Object, name As String, ParamArray args() As Object) As Object
         Dim m = target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static)

@@ -27,19 +27,6 @@ Public Class TabLayoutTests
         Next
     End Sub
 
-    Private Function OpenMain() As frmMain
-        Support.Answer(Of Dialog2)(DialogResult.OK, Sub(d) d.Close())
-        Dim main As New frmMain
-        main.Show()
-        Support.Pump(500)
-        Return main
-    End Function
-
-    Private Shared Sub CloseMain(main As frmMain)
-        Support.Invoke(main, "CloseAllTabsToolStripMenuItem_Click", main, EventArgs.Empty)
-        main.Close()
-    End Sub
-
     ''' <summary>Opens Activity Monitors, CPU Monitor and Database Activity for server S1, as the tree does.</summary>
     Private Sub OpenMonitors(main As frmMain)
         main.AddNewGraphTab("t\Activity Monitors", "S1", conn, "", 0, False)
@@ -65,7 +52,7 @@ Public Class TabLayoutTests
 
     <Fact>
     Public Sub TabsAreTiledListedClosedAndTheServerTreeComesBack()
-        Dim main = OpenMain()
+        Dim main = Support.OpenMain()
         Try
             OpenMonitors(main)
             main.AddNewBubbleTab("Connection Bubble Graph", "t\Connection Bubble Graph", "S1", conn, "", 0, False)
@@ -110,13 +97,13 @@ Public Class TabLayoutTests
             main.CloseAllTabsToolStripMenuItem.PerformClick()
             Assert.Empty(main.SandDockManager1.Documents)
         Finally
-            CloseMain(main)
+            Support.CloseMain(main)
         End Try
     End Sub
 
     <Fact>
     Public Sub SavedLayoutComesBackWithItsServersRatesGuidsAndContent()
-        Dim main = OpenMain()
+        Dim main = Support.OpenMain()
         Try
             Support.Answer(Of Form)(DialogResult.OK)
             Click(main, "SaveLayoutToolStripMenuItem1_Click")
@@ -160,13 +147,13 @@ Public Class TabLayoutTests
                 End Using
             Next
         Finally
-            CloseMain(main)
+            Support.CloseMain(main)
         End Try
     End Sub
 
     <Fact>
     Public Sub RowsAndColumnsFollowTheTabCountAndHorizontalFillsRowByRow()
-        Dim main = OpenMain()
+        Dim main = Support.OpenMain()
         Try
             main.SandDockManager1.SerializeTabbedDocuments = True
             Dim expected = {"1,0", "1,1", "1,2", "1,3", "2,2", "2,3", "3,2", "3,3", "4,2", "4,3"}
@@ -185,7 +172,7 @@ Public Class TabLayoutTests
             Support.Invoke(main, "Tile", "vert")
             Assert.Equal("V(1,1,1,1,1)", Shape(main))
         Finally
-            CloseMain(main)
+            Support.CloseMain(main)
         End Try
     End Sub
 
@@ -205,19 +192,19 @@ Public Class TabLayoutTests
         dt.Rows.Add(Guid.NewGuid.ToString, "S4\CPU Monitor", conn, "t", "S4", 5)
         dt.WriteXmlSchema(Path.Combine(Application.StartupPath, "res", "savedlayout.xsd"), True)
         dt.WriteXml(Path.Combine(Application.StartupPath, "res", "savedlayout.xml"), True)
-        Dim main = OpenMain()
+        Dim main = Support.OpenMain()
         Try
             Assert.False(CBool(Support.Invoke(main, "LoadSavedFeatures")))
             Assert.Equal({"CPUGraph|" & g1.ToString & "|SRV\INST|6", "DatabaseActivityGraphTab|" & g2.ToString & "|S2|9"},
                          main.SandDockManager1.Documents.Cast(Of TheTabDoc).Select(Function(t) String.Join("|", t.GetType().Name, t.Guid, t.ServerName, t.RefreshRate)))
         Finally
-            CloseMain(main)
+            Support.CloseMain(main)
         End Try
     End Sub
 
     <Fact>
     Public Sub ControlGuidsAreCollectedFromNestedElementsInnerFirst()
-        Dim main = OpenMain()
+        Dim main = Support.OpenMain()
         Try
             Dim ids = Enumerable.Range(0, 4).Select(Function(k) Guid.NewGuid).ToArray()
             Dim x As New XmlDocument
@@ -227,7 +214,7 @@ Public Class TabLayoutTests
             Dim found = CType(GetType(frmMain).GetField("guidArray", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(main), ArrayList)
             Assert.Equal({ids(0), ids(2), ids(1), ids(3)}, found.Cast(Of Guid))
         Finally
-            CloseMain(main)
+            Support.CloseMain(main)
         End Try
     End Sub
 End Class
