@@ -222,7 +222,7 @@ Public Class ActivityGraphTab
         lblResourceBarTitle.BackColor = Color.Transparent
         lblResourceBarTitle.Location = New Point(0, 0)
         lblResourceBarTitle.Dock = DockStyle.Top
-        Me.Text = "Activity: " & sServer & "\" & DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        Me.Text = "Activity: " & ServerName & "\" & DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture)
         mStartTime = Date.Now
         ToolTip1.ToolTipTitle = "Filter Help"
         ToolTip1.ToolTipIcon = ToolTipIcon
