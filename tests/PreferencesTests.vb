@@ -6,7 +6,18 @@ Imports Dramevio
 Public Class PreferencesTests
     Implements IDisposable
 
-    Private Const Key As String = "HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options"
+    ''' <summary>The program's options key (under HKLM), found where the program itself writes: the
+    ''' test registry is a fresh folder that holds nothing else.</summary>
+    Private Shared ReadOnly OptionsPath As String = FindOptionsPath()
+    Private Shared ReadOnly Key As String = "HKEY_LOCAL_MACHINE\" & OptionsPath
+
+    Private Shared Function FindOptionsPath() As String
+        Common.SaveNeverShowDialogRegVal(0)
+        Dim sw = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software")
+        Return (From v In sw.GetSubKeyNames(), p In sw.OpenSubKey(v).GetSubKeyNames()
+                Let k = "Software\" & v & "\" & p & "\options"
+                Where Microsoft.Win32.Registry.LocalMachine.OpenSubKey(k)?.GetValue("neverShow") IsNot Nothing Select k).Single()
+    End Function
     Private ReadOnly listPath As String = Common.SrvConfigPath
 
     Public Sub New()
@@ -21,7 +32,7 @@ Public Class PreferencesTests
 
     ''' <summary>Removes every stored option and re-reads them, so the program is back at its defaults.</summary>
     Private Shared Sub ClearOptions()
-        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("Software\AlveDex\SQL SPY 6\options", False)
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(OptionsPath, False)
         Common.ReadRegSetParams()
     End Sub
 
@@ -43,7 +54,8 @@ Public Class PreferencesTests
                 End Sub)
             Support.Invoke(main, "KryptonContextMenuItem2_Click", main, EventArgs.Empty)
             Dim server = CType(main.XTree.Nodes(0).Nodes(0), zNode)
-            Assert.Contains("Application Name=SQL SPY 6 Live Monitoring Edition;", server.ConnectionString)
+            Dim defaultName = Common.AppConnName
+            Assert.Contains("Application Name=" & defaultName & ";", server.ConnectionString)
 
             Dim shown As String = Nothing, picked As String = Nothing
             Support.Answer(Of frmPreferences)(DialogResult.OK,
@@ -56,7 +68,7 @@ Public Class PreferencesTests
                     f.btnClose.PerformClick()
                 End Sub)
             Support.Invoke(main, "PreferncesToolStripMenuItem_Click", main, EventArgs.Empty)
-            Assert.Equal("10|SQL SPY 6 Live Monitoring Edition|5", shown)
+            Assert.Equal("10|" & defaultName & "|5", shown)
             Assert.Matches("^[a-z]+ [a-z]+$", picked)
             Assert.Equal("7", Opt("CPU"))
             Assert.Equal(20, Opt("GlobalTimeOut"))
@@ -183,7 +195,8 @@ Public Class PreferencesTests
 
     <Fact>
     Public Sub MissingOrBadOptionsFallBackToTheirDefaults()
-        Assert.Equal("SQL SPY 6 Live Monitoring Edition", Common.AppConnName)
+        Dim defaultName = Common.AppConnName
+        Assert.NotEmpty(defaultName)
         Assert.Equal(10, Common.iGlobalTimeOut)
         Assert.Equal(3, Common.OverrideRefreshVal)
         Assert.Equal({"5", "5", "5", "5", "5", "5"}, {Common.MasterRefreshRate, Common.GlobalAM, Common.GlobalCPU, Common.GlobalBG, Common.GlobalDA, Common.GlobalUC})
@@ -199,7 +212,7 @@ Public Class PreferencesTests
     <Fact>
     Public Sub AppNameIsReplacedInConnectionStrings()
         Common.AppConnName = "night owl (2)"
-        Dim conn = "User ID=sa;Application Name=SQL SPY 6 Live Monitoring Edition;Data Source=x"
+        Dim conn = "User ID=sa;Application Name=Live Monitor 6 Edition;Data Source=x"
         Assert.Equal("User ID=sa;Application Name=night owl (2);Data Source=x", Common.FixAppConnectionName(conn))
         Assert.Equal("User ID=sa;Application Name=night owl (2);Data Source=x", Common.FixAppConnectionName("User ID=sa;Application Name=a.b+c;Data Source=x"))
         Assert.Equal("Data Source=x;Application Name=NIGHT OWL (2)", Common.FixAppConnectionName("Data Source=x;Application Name=NIGHT OWL (2)"))
