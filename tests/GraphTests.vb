@@ -63,6 +63,19 @@ Public Class GraphTests
     End Sub
 
     <Fact>
+    Public Sub LastUpdatedTextIsPaintedInTheTextColourOnlyWhenShown()
+        Dim g = NewGraph()
+        g.TextColor = Brushes.Red
+        Dim red = Function()
+                      Dim bmp = g.PaintTo(New Bitmap(200, 105))
+                      Return Enumerable.Range(0, 200 * 105).Select(Function(p) bmp.GetPixel(p Mod 200, p \ 200)).Count(Function(c) c.A > 128 AndAlso c.R > 200 AndAlso c.G < 60)
+                  End Function
+        Assert.Equal(0, red())
+        g.ShowLastUpdatedDate = True
+        Assert.InRange(red(), 20, 200 * 105)
+    End Sub
+
+    <Fact>
     Public Sub GridIsDrawnOnlyWhenItsColourDiffersFromTheBackColour()
         Dim g = NewGraph()
         g.GridColor = Color.Red

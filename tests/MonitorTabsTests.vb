@@ -77,6 +77,7 @@ Public Class MonitorTabsTests
         Dim row = Function(p As String) grid.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) CStr(r.Cells("Program").Value) = p)
         Assert.True(WaitFor(Function() row("TabsA") IsNot Nothing AndAlso row("TabsB") IsNot Nothing))
         Assert.Equal("Sales", row("TabsA").Cells("DB").Value)
+        Assert.Matches("^Last Updated: \d{1,2}:\d\d:\d\d", tab.lblLastUpdated.Text)
 
         ' Double-click TabsA: its Resource Usage Cost report with the SQL it ran.
         grid.CurrentCell = row("TabsA").Cells(0)
@@ -143,11 +144,16 @@ Public Class MonitorTabsTests
     <Fact>
     Public Sub BubbleGraphCountsTheSessionsAndStaysPausedOnReload()
         Connect("TabsA") : Connect("TabsB")
+        ' A session in WAITFOR DELAY waits without being blocked: "Wait time > 0".
+        Dim sleeper As New SqlCommand("WAITFOR DELAY '00:00:10'", Connect("TabsC"))
+        Dim delayed = Threading.Tasks.Task.Run(Sub() sleeper.ExecuteNonQuery())
         Dim tab = CType(Open("Connection Bubble Graph"), BubbleTab)
         Dim counts = Member(tab, "ConnTypeDisplayCntl")
         Assert.True(WaitFor(Function() CInt(Member(tab, "TotalBubbles")) > 0))
         Assert.InRange(CInt(Member(counts, "Waiting")), 2, 99)
         Assert.InRange(CInt(Member(counts, "Executing")), 1, 99)
+        Assert.Equal(1, CInt(Member(counts, "WaitOverZero")))
+        Assert.Equal(0, CInt(Member(counts, "Blocked")))
         Assert.Equal(CInt(Member(tab, "TotalBubbles")), CType(Member(tab, "table"), DataTable).Rows.Count)
         Support.Invoke(tab, "tbPause_Click1", tab.tbPause, EventArgs.Empty)
         Assert.False(tab.Timer1.Enabled)
@@ -156,6 +162,45 @@ Public Class MonitorTabsTests
         Assert.True(WaitFor(Function() Not worker.IsBusy))
         Support.Pump(300)
         Assert.False(tab.Timer1.Enabled)
+        Assert.True(delayed.Wait(15000))
+    End Sub
+
+    <Fact>
+    Public Sub MonitorsOpenAtRateTwoWithTheOverrideOn()
+        Try
+            For Each o In {"RefreshValOverRide=1", "AM=2", "CPU=2", "UC=2"}
+                PreferencesTests.SetOpt(o.Split("="c)(0), o.Split("="c)(1))
+            Next
+            For Each monitor In {"Activity Monitors", "CPU Monitor", "User Connections"}
+                Assert.Equal(2, CType(Member(Open(monitor), "ToolStripNum1"), ToolStripNum).Value)
+            Next
+            Assert.Equal(3, main.SandDockManager1.Documents.Length)
+        Finally
+            PreferencesTests.ClearOptions()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PauseClickedDuringAScanStaysPausedAndAPausedDoubleClickWarns()
+        Connect("TabsA")
+        For Each t In {("Activity Monitors", "tmrGraph", "tbPause_Click"), ("CPU Monitor", "Timer1", "tbPause_Click"),
+                       ("Connection Bubble Graph", "Timer1", "tbPause_Click1"), ("User Connections", "tmrScan", "tbPause_Click")}
+            Dim tab = Open(t.Item1)
+            Support.Pump(200)
+            Dim timer = CType(Member(tab, t.Item2), Timer), worker = CType(Member(tab, "mBkWorkerEx"), ComponentModel.BackgroundWorker)
+            Support.Invoke(tab, t.Item2 & "_Tick", timer, EventArgs.Empty)
+            Assert.True(worker.IsBusy)
+            Support.Invoke(tab, t.Item3, Member(tab, "tbPause"), EventArgs.Empty)
+            Assert.True(WaitFor(Function() Not worker.IsBusy))
+            Support.Pump(300)
+            Assert.False(timer.Enabled, t.Item1)
+        Next
+        Dim uc = CType(main.SandDockManager1.ActiveTabbedDocument, UserConnTab), grid = uc.kDataGridView
+        Assert.True(WaitFor(Function() grid.RowCount > 0))
+        grid.CurrentCell = grid.Rows(0).Cells(0)
+        Support.Answer(Of Form)(DialogResult.OK)
+        Support.Invoke(uc, "ucGrid_DoubleClick", grid, EventArgs.Empty)
+        Assert.StartsWith("User Connection Monitor is paused!", Support.Messages.First())
     End Sub
 
     <Fact>

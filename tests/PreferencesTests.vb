@@ -31,7 +31,7 @@ Public Class PreferencesTests
     End Sub
 
     ''' <summary>Removes every stored option and re-reads them, so the program is back at its defaults.</summary>
-    Private Shared Sub ClearOptions()
+    Friend Shared Sub ClearOptions()
         Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(OptionsPath, False)
         Common.ReadRegSetParams()
     End Sub
@@ -40,7 +40,7 @@ Public Class PreferencesTests
         Return Microsoft.Win32.Registry.GetValue(Key, name, Nothing)
     End Function
 
-    Private Shared Sub SetOpt(name As String, value As Object)
+    Friend Shared Sub SetOpt(name As String, value As Object)
         Microsoft.Win32.Registry.SetValue(Key, name, value)
     End Sub
 

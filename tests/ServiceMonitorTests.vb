@@ -132,6 +132,8 @@ Public Class ServiceMonitorTests
             Monitor("NOWHERE")
             Support.Answer(Of Form)(DialogResult.OK)
             Using tab As New ServiceTab("t")
+                ' Its first load, run by the designer's Colorize, already failed: the tab starts paused.
+                Assert.False(tab.Timer1.Enabled)
                 Support.Messages.Clear()
                 tab.Timer1.Enabled = True
                 Support.Invoke(tab, "tbRefresh_Click", tab, EventArgs.Empty)

@@ -355,6 +355,8 @@ Partial Public Class TheGraph
             End If
             '' *************************** DRAW TIMELINE  - END *****************************
 
+            If _ShowLastUpdatedDate Then e.Graphics.DrawString(strDate, _font, _TextColor, 2, 2)
+
         Catch om As OutOfMemoryException
             '' THrown if memory is low
             _ErrorString = om.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString

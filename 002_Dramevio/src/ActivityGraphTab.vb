@@ -70,6 +70,11 @@ Public Class ActivityGraphTab
         ' toolstrip is switched to ManagerRenderMode below so that it uses this renderer.
         CType(ToolStripManager.Renderer, ToolStripProfessionalRenderer).RoundedEdges = False
 
+        ' The range is set before the value, and MinValue comes from OverrideRefreshVal instead
+        ' of the designer's 3.
+        ToolStripNum1.MinValue = OverrideRefreshVal
+        ToolStripNum1.MaxValue = 120
+
         ' A restored layout keeps its saved rate; otherwise the rate comes from
         ' GetRefreshRate("AM").
         If Not FromSavedLayout Then
@@ -77,11 +82,6 @@ Public Class ActivityGraphTab
         Else
             ToolStripNum1.Value = RefreshRate
         End If
-
-        ' The value is set before this range is replaced, and MinValue comes from
-        ' OverrideRefreshVal instead of the designer's 3.
-        ToolStripNum1.MinValue = OverrideRefreshVal
-        ToolStripNum1.MaxValue = 120
         ToolStripNum1.Width = 50
 
         ' The spinner holds seconds and the timer wants milliseconds, so the default of 5 becomes
@@ -243,10 +243,10 @@ Public Class ActivityGraphTab
     End Sub
 
     Private Sub tbPause_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tbPause.Click
-        If tmrGraph.Enabled Then
+        If Not blnPaused Then
             tmrGraph.Enabled = False
-            ' blnPaused mirrors the timer state so that a refresh-rate change does not restart a
-            ' paused graph.
+            ' blnPaused keeps the pause state, so that neither a refresh-rate change nor a scan
+            ' that completes restarts a paused graph.
             blnPaused = Not tmrGraph.Enabled
 
             ' The icon is loaded from the images folder under sAppPAth on each click. FromFile
@@ -256,7 +256,7 @@ Public Class ActivityGraphTab
             tbPause.ToolTipText = "Start"
             tbMessage.Text = "Paused"
 
-        ElseIf Not tmrGraph.Enabled Then
+        ElseIf blnPaused Then
 
             ' Assigning a WithEvents field rewires the Handles methods to the new instance, so
             ' DoWork and RunWorkerCompleted still fire for a recreated worker.
@@ -588,10 +588,10 @@ Public Class ActivityGraphTab
             ' graph point and one bar update.
             SetProgressBarValues()
             ForceGarbageCollection()
-            ' Restarting in Finally means every outcome schedules the next tick: a cancel, an
-            ' error or a bad result. Elapsed time, resource bars and garbage collection all run
-            ' first, so their cost adds to the gap before the next scan.
-            tmrGraph.Start()
+            ' Restarting in Finally means every outcome schedules the next tick unless the graph
+            ' is paused: a cancel, an error or a bad result. Elapsed time, resource bars and
+            ' garbage collection all run first, so their cost adds to the gap before the next scan.
+            If Not blnPaused Then tmrGraph.Start()
         End Try
     End Sub
 

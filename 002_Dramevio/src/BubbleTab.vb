@@ -493,17 +493,17 @@ Partial Public Class BubbleTab
     End Sub
 
     Private Sub tbPause_Click1(ByVal sender As Object, ByVal e As EventArgs) Handles tbPause.Click
-        If Timer1.Enabled = True Then
+        If Not blnPaused Then
             Timer1.Enabled = False
-            ' blnPaused tracks the timer after each toggle so that a rate change does not resume
-            ' polling.
+            ' blnPaused keeps the pause state after each toggle so that neither a rate change nor
+            ' a completed scan resumes polling.
             blnPaused = Not Timer1.Enabled
             tbPause.Image = Image.FromFile(sAppPAth & "/images/servicerunning.ico")
             tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim
             Me.Text = Me.TabText
             tbMessage.Text = "Paused"
-        ElseIf Timer1.Enabled = False Then
+        ElseIf blnPaused Then
             ' Removes "Stopped" from the tab text when polling resumes.
             Me.TabText = Regex.Replace(Me.TabText, "Stopped", "")
             Timer1.Enabled = True

@@ -84,7 +84,7 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
             Return
         Catch ex As System.Threading.ThreadAbortException
             ' ResetAbort cancels the pending abort so the handler completes and the Finally
-            ' restarts the timer.
+            ' restarts the timer unless paused.
             System.Threading.Thread.ResetAbort()
         Catch exth As Exception
             mxErrorHandler.ErrHandler(exth, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
@@ -93,7 +93,7 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
             ForceGarbageCollection()
             mFinishTime = DateTime.Now
             Me.KryptonHeaderGroup1.ValuesPrimary.Description = Common.ElapsedTime(mFinishTime, mStartTime)
-            Me.Timer1.Start()
+            If Me.blnPaused = False Then Me.Timer1.Start()
         End Try
     End Sub
 
@@ -183,6 +183,8 @@ ByVal Text As String)
         sConnectionString = FixAppConnectionName(ConnectionStr)
         TheConnectionStr = sConnectionString
         ServerName = s
+        ToolStripNum1.MinValue = OverrideRefreshVal
+        ToolStripNum1.MaxValue = 120
         If FromSavedLayout = False Then
             ' A new panel takes the stored CPU refresh rate, and a panel restored from a saved
             ' layout takes the rate passed in.
@@ -190,8 +192,6 @@ ByVal Text As String)
         Else
             ToolStripNum1.Value = RefreshRate
         End If
-        ToolStripNum1.MinValue = OverrideRefreshVal
-        ToolStripNum1.MaxValue = 120
         ToolStripNum1.Width = 50
         ' The refresh rate is in seconds and Interval is in milliseconds, so 5 gives 5000.
         Timer1.Interval = ToolStripNum1.Value * 1000
@@ -264,7 +264,7 @@ ByVal Text As String)
     End Sub
 
     Private Sub tbPause_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbPause.Click
-        If Me.Timer1.Enabled = True Then
+        If Me.blnPaused = False Then
             Me.Timer1.Enabled = False
             Me.blnPaused = Not Me.Timer1.Enabled
             Dim img1 As Image
@@ -278,7 +278,7 @@ ByVal Text As String)
             Me.tbMessage.Text = "Paused"
         Else
 
-            If Me.Timer1.Enabled = False Then
+            If Me.blnPaused = True Then
                 ' Any "Stopped" marker is removed from the tab title when polling resumes.
                 Me.TabText = Regex.Replace(Me.TabText, "Stopped", "")
                 If Me.mBkWorkerEx Is Nothing Then

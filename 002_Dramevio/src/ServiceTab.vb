@@ -50,7 +50,8 @@ Public Class ServiceTab
         Timer1.Interval = ToolStripNum1.Value * 1000
         ToolStripNum1.AutoToolTip = True
         ToolStrip1.RenderMode = ToolStripRenderMode.ManagerRenderMode
-        Timer1.Enabled = True
+        ' The designer's Colorize loads the services first; an error there has already paused the tab.
+        If Not blnPaused Then Timer1.Enabled = True
 
         ' The strip is added after the Fill header group so that it is docked first and takes the
         ' top edge. The header group then fills only the space below it.

@@ -307,6 +307,7 @@ Public Class UserConnTab
             GridBindingSource.Sort = GridBindingSource.Sort
             ' Notify the user that the grid contains new data.
             DisplayStatus("Last Scan Complete")
+            lblLastUpdated.Text = "Last Updated: " & Date.Now.ToLongTimeString()
         Catch exBadReader As Exception
             ' Most likely the result of a failed connection.
             DisplayStatus(String.Format("Ready (last attempt failed: {0})", _
@@ -384,8 +385,8 @@ Public Class UserConnTab
             ForceGarbageCollection()
             ' The tick handler stops the timer before starting the worker, and this is where it
             ' starts again, so a slow query never overlaps the next scan. It restarts whatever the
-            ' outcome, including errors and cancellation.
-            tmrScan.Start()
+            ' outcome, including errors and cancellation, unless the monitor is paused.
+            If blnPaused = False Then tmrScan.Start()
         End Try
     End Sub
 
@@ -999,7 +1000,7 @@ Public Class UserConnTab
 
                 ' While paused the grid is stale, so a spid may since belong to another
                 ' connection. The report still runs after the warning.
-                If tbPause.CheckState = CheckState.Checked Then
+                If blnPaused Then
 
                     MessageBox.Show("User Connection Monitor is paused!" & _
                               Environment.NewLine & "SPID numbers are recycled and what you are querying on could now apply to another connection." & _
@@ -1129,13 +1130,13 @@ Public Class UserConnTab
     End Sub
 
     ''' <summary>
-    ''' blnPaused mirrors the timer state. ToolStripTrackBar1_ValueChanged reads it, so a rate
-    ''' change while paused does not restart scanning.
+    ''' blnPaused keeps the pause state. ToolStripTrackBar1_ValueChanged and the scan's completion
+    ''' read it, so neither restarts scanning while paused.
     ''' </summary>
     Private Sub tbPause_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles tbPause.Click
 
-        If tmrScan.Enabled = True Then
+        If blnPaused = False Then
             tmrScan.Enabled = False
             blnPaused = Not tmrScan.Enabled
             Dim imgRunning As Image
@@ -1146,7 +1147,7 @@ Public Class UserConnTab
             Me.Text = Me.TabText
             tbMessage.Text = "Paused"
 
-        ElseIf tmrScan.Enabled = False Then
+        ElseIf blnPaused = True Then
             Me.TabText = Regex.Replace(Me.TabText, "Stopped", "")
             tmrScan.Enabled = True
             blnPaused = Not tmrScan.Enabled
@@ -1204,15 +1205,15 @@ Public Class UserConnTab
         ' is not a ToolStripProfessionalRenderer.
         DirectCast(ToolStripManager.Renderer, ToolStripProfessionalRenderer).RoundedEdges = False
 
+        ToolStripNum1.MinValue = OverrideRefreshVal
+        ToolStripNum1.MaxValue = 120
+
         ' A saved layout restores its own rate; otherwise the "UC" default from Common is used.
         If Not (FromSavedLayout) Then
             ToolStripNum1.Value = Common.GetRefreshRate("UC")
         Else
             ToolStripNum1.Value = RefreshRate
         End If
-
-        ToolStripNum1.MinValue = OverrideRefreshVal
-        ToolStripNum1.MaxValue = 120
 
         ToolStripNum1.Width = 50
         ' Seconds to milliseconds, so 5 gives 5000; this replaces the designer's 2300.

@@ -1,6 +1,7 @@
 ' Part of the SQL Server stand-in (see Server.vb): the engine. One in-memory SQLite database with
 ' an attached "sys" database whose tables are refilled from the live sessions before each batch;
-' T-SQL that SQLite reads differently is translated, KILL, DECLARE and SELECT @v = are run here.
+' T-SQL that SQLite reads differently is translated, KILL, WAITFOR DELAY, DECLARE and SELECT @v =
+' are run here.
 Module Engine
     Friend Db As SqliteConnection
     Friend Current As Session
@@ -48,7 +49,8 @@ Module Engine
         Return If(text Is Nothing, Nothing, SHA1.Create().ComputeHash(Encoding.Unicode.GetBytes(text)))
     End Function
 
-    ' The sys tables from the live state; Current holds the engine, suspended sessions wait for it.
+    ' The sys tables from the live state; Current holds the engine, suspended sessions wait for it
+    ' (blocked by Current) or for their WAITFOR DELAY (not blocked).
     Sub Refill()
         Dim all As Session()
         SyncLock Sessions
@@ -59,11 +61,11 @@ Module Engine
                  "DELETE FROM sys.dm_exec_sql_text; DELETE FROM sys.fn_get_sql; DELETE FROM sys.dm_exec_cached_plans")
             Dim texts As New HashSet(Of String)
             For Each s In all
-                Dim waiting = s.Status = "suspended"
-                Insert("sysprocesses", s.Spid, If(waiting, Current.Spid, 0), If(waiting, CLng((Date.Now - s.WaitSince).TotalMilliseconds), 0L), s.DbId,
+                Dim waiting = s.Status = "suspended", blocked = waiting AndAlso Not s.Delayed
+                Insert("sysprocesses", s.Spid, If(blocked, Current.Spid, 0), If(waiting, CLng((Date.Now - s.WaitSince).TotalMilliseconds), 0L), s.DbId,
                        s.CpuTicks \ 10000, s.Rows, s.MemPages, Stamp(s.LoginTime), Stamp(s.LastBatch), s.Status, Handle(s.LastText),
                        s.Host, s.Program, s.HostProcess.ToString(), s.Cmd, s.LoginName)
-                If waiting OrElse s Is Current Then Insert("dm_tran_locks", s.Spid, "OBJECT", "X", If(waiting, "WAIT", "GRANT"))
+                If blocked OrElse s Is Current Then Insert("dm_tran_locks", s.Spid, "OBJECT", "X", If(waiting, "WAIT", "GRANT"))
                 If s.LastText IsNot Nothing AndAlso texts.Add(s.LastText) Then
                     Insert("dm_exec_sql_text", Handle(s.LastText), s.DbId, s.LastText)
                     Insert("fn_get_sql", Handle(s.LastText), s.DbId, s.LastText)
@@ -91,6 +93,10 @@ Module Engine
                 Dim m = Regex.Match(st, "^\s*KILL\s+(\d+)\s*$", RegexOptions.IgnoreCase)
                 If m.Success Then
                     Kill(s, CInt(m.Groups(1).Value)) : t.Done(doneTok, 1, 0) : Continue For
+                End If
+                m = Regex.Match(st, "^\s*WAITFOR\s+DELAY\s+'(\d\d:\d\d:\d\d(?:\.\d{1,3})?)'\s*$", RegexOptions.IgnoreCase)
+                If m.Success Then
+                    Delay(s, TimeSpan.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture)) : t.Done(doneTok, 0, 0) : Continue For
                 End If
                 If Regex.IsMatch(st, "^\s*DECLARE\s", RegexOptions.IgnoreCase) Then
                     For Each v As Match In Regex.Matches(st, "@(\w+)") : vars(v.Groups(1).Value) = DBNull.Value : Next
@@ -122,6 +128,22 @@ Module Engine
         t.Done(If(rpc, &HFE, &HFD), If(failed, 2, 0), 0)
         Return t.ToArray()
     End Function
+
+    ' WAITFOR DELAY: the session lets go of the engine and is suspended, not blocked, for the time;
+    ' then it takes the engine again and the rest of the batch reads the state anew. The time away
+    ' from the engine is not counted as the batch's CPU.
+    Sub Delay(s As Session, d As TimeSpan)
+        s.Status = "suspended" : s.WaitSince = Date.Now : s.Delayed = True
+        Dim away = Stopwatch.StartNew()
+        Monitor.Exit(Gate)
+        Try
+            Thread.Sleep(d)
+        Finally
+            Monitor.Enter(Gate)
+            s.Status = "running" : s.Delayed = False : Current = s : s.CpuTicks -= away.Elapsed.Ticks
+        End Try
+        Refill()
+    End Sub
 
     Sub Kill(s As Session, n As Integer)
         If n = s.Spid Then Throw New SqlFail(6104, 16, "Cannot use KILL to kill your own process.")

@@ -95,7 +95,7 @@ Class Session
     Public LoginName, Host, Program, LastText, Status, Cmd As String
     Public LoginTime, LastBatch, WaitSince As Date
     Public CpuTicks, Rows, MemPages As Long
-    Public Killed As Boolean
+    Public Killed, Delayed As Boolean
     Public ReadOnly Client As TcpClient
     ReadOnly st As NetworkStream
     Dim PacketSize As Integer = 4096, LoginDb As Integer
