@@ -63,6 +63,18 @@ Public Class GraphTests
     End Sub
 
     <Fact>
+    Public Sub FillStyleDrawsEachSampleAsAShortCurveUpFromItsHeight()
+        Dim g = Add(NewGraph(), 51, 51)
+        g.GraphStyle = Graph.TheGraph.GraphStyleEnum.Fill
+        Dim bmp = g.PaintTo(New Bitmap(200, 105))
+        Dim rows = Enumerable.Range(0, 200 * 105).Where(Function(p) IsLine(bmp.GetPixel(p Mod 200, p \ 200))).Select(Function(p) p \ 200).ToList()
+        ' The sample's height is y = 50; its curve rises at most 10 px from there and never falls.
+        Assert.NotEmpty(rows)
+        Assert.InRange(rows.Min(), 38, 50)
+        Assert.InRange(rows.Max(), 40, 52)
+    End Sub
+
+    <Fact>
     Public Sub LastUpdatedTextIsPaintedInTheTextColourOnlyWhenShown()
         Dim g = NewGraph()
         g.TextColor = Brushes.Red
@@ -73,6 +85,15 @@ Public Class GraphTests
         Assert.Equal(0, red())
         g.ShowLastUpdatedDate = True
         Assert.InRange(red(), 20, 200 * 105)
+    End Sub
+
+    <Fact>
+    Public Sub DisposingAGraphLeavesTheSharedBrushesUsable()
+        NewGraph().Dispose()
+        Using bmp As New Bitmap(4, 4), gr = Graphics.FromImage(bmp)
+            gr.FillRectangle(Brushes.LightCoral, 0, 0, 4, 4)
+            gr.FillRectangle(Brushes.LightGray, 0, 0, 4, 4)
+        End Using
     End Sub
 
     <Fact>

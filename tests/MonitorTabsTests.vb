@@ -204,6 +204,28 @@ Public Class MonitorTabsTests
     End Sub
 
     <Fact>
+    Public Sub UserConnectionsScansAgainAfterAReadThatCannotStart()
+        Dim tab = CType(Open("User Connections"), UserConnTab), script = Common.sUserConnScriptMain
+        Try
+            Assert.True(WaitFor(Function() tab.lblLastUpdated.Text.StartsWith("Last Updated")))
+            Support.Invoke(tab, "tbPause_Click", tab.tbPause, EventArgs.Empty)
+            Dim worker = CType(Member(tab, "mBkWorkerEx"), ComponentModel.BackgroundWorker)
+            Assert.True(WaitFor(Function() Not worker.IsBusy AndAlso Not CBool(Member(tab, "isExecuting"))))
+            Dim scan = Function(sql As String)
+                           Common.sUserConnScriptMain = sql
+                           tab.lblLastUpdated.Text = ""
+                           Support.Invoke(tab, "tmrScan_Tick", tab.tmrScan, EventArgs.Empty)
+                           Return WaitFor(Function() tab.lblLastUpdated.Text <> "", 3000)
+                       End Function
+            ' No command text: the read fails to start, and the next scan still runs.
+            Assert.False(scan(Nothing))
+            Assert.True(scan(script))
+        Finally
+            Common.sUserConnScriptMain = script
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CpuMonitorPlotsTheServersCpu()
         Dim expected As Double
         Using c = Connect("TabsA"), cmd As New SqlCommand(Common.sCPUScript, c)
@@ -280,6 +302,14 @@ Public Class MonitorTabsTests
         Assert.Equal("(Moderate)", Common.RUC_Scale(848))
         Assert.Equal("(High)", Common.RUC_Scale(2541))
         Assert.Equal("(Heavy)", Common.RUC_Scale(3000))
+        ' A decimal comma in the user's culture is not read as a thousands separator.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Assert.Equal("(Moderate)", Common.RUC_Scale(1000.5))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>

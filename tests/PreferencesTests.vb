@@ -133,7 +133,7 @@ Public Class PreferencesTests
                 Support.Answer(Of Form)(DialogResult.OK)
                 Support.Invoke(main, "mnuVisitFensaRel_Click", main, EventArgs.Empty)
                 For n = 1 To 50
-                    If File.Exists(got) Then Exit For
+                    If File.Exists(got) AndAlso New FileInfo(got).Length > 0 Then Exit For
                     Support.Pump(100)
                 Next
                 Assert.Empty(Support.Messages)

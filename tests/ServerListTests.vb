@@ -160,6 +160,12 @@ Public Class ServerListTests
             Assert.Matches("^10\.[0-9.]+$", Common.RetrieveSQLVersion(conn))
             Assert.Equal("200", Common.RetrieveSQLVersion(bad))
             Assert.Equal("", Common.RetrieveSQLVersion(""))
+            ' An error that an earlier query left behind does not fail a later lookup.
+            Dim failed As New DataSet
+            Common.ExecuteTheDamnQuery("x", "SELECT 1", bad, failed, "", "")
+            Assert.Equal(10, Common.GetSQLVersion(conn))
+            Common.ExecuteTheDamnQuery("x", "SELECT 1", bad, failed, "", "")
+            Assert.Matches("^10\.[0-9.]+$", Common.RetrieveSQLVersion(conn))
             ' AddNewServerToTree refuses a version below 7 (with a message) and an unreadable server (without).
             Support.Answer(Of Form)(DialogResult.OK)
             Support.Invoke(main, "AddNewServerToTree", "SRV", conn, 6)
@@ -167,6 +173,8 @@ Public Class ServerListTests
             Support.Invoke(main, "AddNewServerToTree", "SRV", bad, 10)
             Assert.Equal(1, Support.Messages.Count)
             Assert.Empty(Servers(main))
+            Assert.True(CBool(Support.Invoke(main, "AddNewServerToTree", "SRV", conn, 10)))
+            Assert.Equal(1, Servers(main).Count)
             main.Close()
         End Using
     End Sub

@@ -27,4 +27,17 @@ Public Class StartTests
             IO.File.Delete(path)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub WithNoDataFolderTheUserIsNew()
+        Dim c7f = IO.Path.Combine(Application.StartupPath, "c7f")
+        IO.Directory.Move(c7f, c7f & ".away")
+        Try
+            Using main As New frmMain
+                Assert.True(CBool(Support.Invoke(main, "isFirstTimeUser")))
+            End Using
+        Finally
+            IO.Directory.Move(c7f & ".away", c7f)
+        End Try
+    End Sub
 End Class

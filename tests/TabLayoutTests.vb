@@ -62,7 +62,7 @@ Public Class TabLayoutTests
             Assert.Equal("S1\Connection Bubble Graph", main.Panel0.Text)
 
             Click(main, "HortToolStripMenuItem_Click")
-            Assert.Equal("H(H(1,1),H(1,1))", Shape(main))
+            Assert.Equal("H(V(1,1),V(1,1))", Shape(main))
             Click(main, "VerticalToolStripMenuItem_Click")
             Assert.Equal("V(1,1,1,1)", Shape(main))
             Click(main, "MergeToolStripMenuItem_Click")
@@ -96,6 +96,7 @@ Public Class TabLayoutTests
 
             main.CloseAllTabsToolStripMenuItem.PerformClick()
             Assert.Empty(main.SandDockManager1.Documents)
+            main.mnuCloseAllBut.PerformClick()
         Finally
             Support.CloseMain(main)
         End Try
@@ -168,7 +169,7 @@ Public Class TabLayoutTests
                 main.SandDockManager1.Documents(n).Close()
             Next
             Support.Invoke(main, "Tile", "horz")
-            Assert.Equal("H(H(1,1,1),H(1,1))", Shape(main))
+            Assert.Equal("H(V(1,1,1),V(1,1))", Shape(main))
             Support.Invoke(main, "Tile", "vert")
             Assert.Equal("V(1,1,1,1,1)", Shape(main))
         Finally

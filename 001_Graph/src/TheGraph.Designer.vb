@@ -42,6 +42,11 @@ Partial Class TheGraph
             End If
             _font = Nothing
 
+            If Not (gx Is Nothing) Then
+                gx.Dispose()
+            End If
+            gx = Nothing
+
         Finally
             MyBase.Dispose(disposing)
         End Try

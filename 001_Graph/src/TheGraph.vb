@@ -8,9 +8,9 @@ Partial Public Class TheGraph
     Inherits PictureBox
 #Region "Private Variable Section"
 
-    <NonSerialized()> Private _TimeLineTextColor As Brush = Brushes.LightGray
+    <NonSerialized()> Private _TimeLineTextColor As Brush = New SolidBrush(Color.LightGray)
     Private _TimeLineColor As Color = Color.WhiteSmoke
-    <NonSerialized()> Private _TextColor As Brush = Brushes.LightCoral
+    <NonSerialized()> Private _TextColor As Brush = New SolidBrush(Color.LightCoral)
     Private _ShowLastUpdatedDate As Boolean
     Private _CommentText As String
     Private _CommentXPos As Integer
@@ -86,7 +86,7 @@ Partial Public Class TheGraph
         End Set
     End Property
 
-    <Category("TheGraph"), Description("Show\Hide Last updated date"), DefaultValue(True), Browsable(True)> Public Property ShowLastUpdatedDate() As Boolean
+    <Category("TheGraph"), Description("Show\Hide Last updated date"), DefaultValue(False), Browsable(True)> Public Property ShowLastUpdatedDate() As Boolean
         Get
             Return _ShowLastUpdatedDate
         End Get
@@ -175,7 +175,7 @@ Partial Public Class TheGraph
         End Set
     End Property
 
-    <Category("TheGraph"), Browsable(True), Description("Comment x position"), DefaultValue(10)> _
+    <Category("TheGraph"), Browsable(True), Description("Comment x position"), DefaultValue(0)> _
     Public Property CommentXPosition() As Integer
         Get
             Return _CommentXPos
@@ -185,7 +185,7 @@ Partial Public Class TheGraph
         End Set
     End Property
 
-    <Category("TheGraph"), Browsable(True), Description("Comment y position"), DefaultValue(10)> _
+    <Category("TheGraph"), Browsable(True), Description("Comment y position"), DefaultValue(0)> _
     Public Property CommentYPosition() As Integer
         Get
             Return _CommentYPos
@@ -305,7 +305,7 @@ Partial Public Class TheGraph
                     x1 = Me.Width - (2 * (values.Count - i + 1))
                     y1 = CInt((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomVAlue))
                     x2 = Me.Width - (2 * (values.Count - i + 1))
-                    y2 = CInt((hoyde * (MaxValue - CInt(values(i - 1))) * (MaxValue - bottomVAlue)))
+                    y2 = CInt((hoyde * (MaxValue - CInt(values(i - 1))) / (MaxValue - bottomVAlue)))
 
                     e.Graphics.DrawBezier(YPen, _
                                          CSng(x1), CSng(y1), _

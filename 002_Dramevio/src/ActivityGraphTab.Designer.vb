@@ -9,15 +9,15 @@ Partial Class ActivityGraphTab
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
-            If mBkWorkerEx IsNot Nothing Then
+            If disposing AndAlso mBkWorkerEx IsNot Nothing Then
                 mBkWorkerEx.Dispose()
                 mBkWorkerEx = Nothing
             End If
-            If GraphWorkload IsNot Nothing Then
+            If disposing AndAlso GraphWorkload IsNot Nothing Then
                 GraphWorkload.Dispose()
                 GraphWorkload = Nothing
             End If
-            If ResourceBars1 IsNot Nothing Then
+            If disposing AndAlso ResourceBars1 IsNot Nothing Then
                 ResourceBars1.Dispose()
                 ResourceBars1 = Nothing
             End If

@@ -294,6 +294,7 @@ Public Class ActivityGraphTab
             GraphWorkload.BackColor = ColorDialog1.Color
 
         End If
+        ColorDialog1.Dispose()
         ' The refresh repaints the graph even when the dialog is cancelled.
         Me.Refresh()
     End Sub
@@ -307,6 +308,7 @@ Public Class ActivityGraphTab
             GraphWorkload.GridColor = ColorDialog1.Color
 
         End If
+        ColorDialog1.Dispose()
         Me.Refresh()
     End Sub
 
@@ -318,6 +320,7 @@ Public Class ActivityGraphTab
         If ColorDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             GraphWorkload.GraphLineColor = ColorDialog1.Color
         End If
+        ColorDialog1.Dispose()
         Me.Refresh()
     End Sub
 
@@ -466,17 +469,17 @@ Public Class ActivityGraphTab
             ' Every row overwrites the fields, so only the last row counts. Columns 0, 1 and 2 are
             ' read as CPU, memory and I/O.
             For Each dr In ds.Tables(0).Rows
-                If dr(0) Is Nothing OrElse CInt(iCPU) < 0 Then
+                If IsDBNull(dr(0)) OrElse CInt(dr(0)) < 0 Then
                     iCPU = 0
                 Else
                     iCPU = dr(0)
                 End If
-                If dr(1) Is Nothing OrElse CInt(iMem) < 0 Then
+                If IsDBNull(dr(1)) OrElse CInt(dr(1)) < 0 Then
                     iMem = 0
                 Else
                     iMem = dr(1)
                 End If
-                If dr(2) Is Nothing OrElse CInt(iIO) < 0 Then
+                If IsDBNull(dr(2)) OrElse CInt(dr(2)) < 0 Then
                     iIO = 0
                 Else
                     iIO = dr(2)

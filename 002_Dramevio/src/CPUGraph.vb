@@ -378,6 +378,7 @@ ByVal Text As String)
         If ColorDialog1.ShowDialog = DialogResult.OK Then
             Me.GraphWorkload.BackColor = ColorDialog1.Color
         End If
+        ColorDialog1.Dispose()
         ' The control repaints even when the dialog is cancelled.
         Me.Refresh()
     End Sub
@@ -391,6 +392,7 @@ ByVal Text As String)
         If ColorDialog1.ShowDialog = DialogResult.OK Then
             Me.GraphWorkload.GridColor = ColorDialog1.Color
         End If
+        ColorDialog1.Dispose()
         Me.Refresh()
     End Sub
 
@@ -403,6 +405,7 @@ ByVal Text As String)
         If ColorDialog1.ShowDialog = DialogResult.OK Then
             Me.GraphWorkload.GraphLineColor = ColorDialog1.Color
         End If
+        ColorDialog1.Dispose()
         Me.Refresh()
     End Sub
 

@@ -52,7 +52,7 @@ Module ClipboardSupport
                         For Each table In ds.Tables
 
                             'add to the string builder
-                            oSB.Append(SaveAsSupport.TableToDelimitedString(table, sDelimiter))
+                            oSB.Append(SaveAsSupport.TableToDelimitedString(table, sDel))
                             ' Two line breaks leave a blank line between table blocks, and also
                             ' after the last one.
                             oSB.Append(vbCrLf)
@@ -87,6 +87,9 @@ Module ClipboardSupport
                 End If
 
             End If
+
+            ' No table to copy gives empty text, which the clipboard accepts where Nothing fails.
+            GridToClipboardDelimiter = String.Empty
 
             'clear object
             oSB.Length = 0

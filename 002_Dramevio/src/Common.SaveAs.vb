@@ -38,9 +38,9 @@ Module SaveAsSupport
             Dim dtCopy As DataTable = dt.Copy()
             Dim iFirstColumn As Integer = 0
             For Each clsColumn As DataColumn In dtCopy.Columns
-                ' With a comma, every header and value is wrapped in double quotes; other
-                ' delimiters write them raw. A column named Source, in any letter case, is
-                ' left out either way.
+                ' With a comma, every header and value is wrapped in double quotes (a quote in a
+                ' value is doubled); other delimiters write them raw. A column named Source, in any
+                ' letter case, is left out either way.
                 If del.Equals(",") Then
                     If iFirstColumn = 1 Then
                         sbHDR.Append(("""" + clsColumn.ColumnName.ToString() + """" & del))
@@ -71,10 +71,10 @@ Module SaveAsSupport
                 For Each clsColumn As DataColumn In dtCopy.Columns
                     If del.Equals(",") Then
                         If iFirstColumn = 1 Then
-                            sbDATA.Append(("""" + clsRows(clsColumn).ToString() + """" & del))
+                            sbDATA.Append(("""" + clsRows(clsColumn).ToString().Replace("""", """""") + """" & del))
                         Else
                             If String.Compare(clsColumn.ColumnName.ToString(), "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
-                                sbDATA.Append(("""" + clsRows(clsColumn).ToString() + """" & del))
+                                sbDATA.Append(("""" + clsRows(clsColumn).ToString().Replace("""", """""") + """" & del))
                             End If
                         End If
                     Else
@@ -111,7 +111,7 @@ Module SaveAsSupport
             ' file as if it were the export.
             Return em1.ToString()
         Catch ex As Exception
-            Return (ex.InnerException.ToString())
+            Return (If(ex.InnerException, ex).ToString())
         End Try
     End Function
 
@@ -261,9 +261,11 @@ Module SaveAsSupport
 
     Friend Sub SaveDataGridData(ByVal strData As String, ByVal strFileName As String)
         Try
-            ' There is no Catch, so write failures reach the caller after the Finally block
-            ' runs.
             My.Computer.FileSystem.WriteAllText(strFileName, strData, False)
+        Catch
+            ' Caught only to set Err.Number, so the Finally block shows no success message; the
+            ' failure goes on to the caller.
+            Throw
         Finally
             If Err.Number = 0 Then
                 MessageBox.Show("Data has been saved to: " & strFileName, "Save Data As", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -336,6 +338,8 @@ Module SaveAsSupport
             'Exit out as no data was passed 
         Catch ex As Exception
             'General error 
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            MessageBox.Show(ex.Message, "Save Data As", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -408,7 +412,7 @@ Module SaveAsSupport
             Return "Resultset Is To Large To Process For Text Display"
         Catch ex As Exception
             mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
-            Return (ex.InnerException.ToString())
+            Return (If(ex.InnerException, ex).ToString())
         Finally
             ' Disposes the copy on every path, including the error returns.
             If dt IsNot Nothing Then

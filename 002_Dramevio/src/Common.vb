@@ -188,6 +188,8 @@ Module Common
         ' GDI+ calls on a Graphics fail until its ReleaseHdc runs, so both contexts are released
         ' before the bitmap is returned.
         bm_gr.ReleaseHdc(dc1)
+        bm_gr.Dispose()
+        g.Dispose()
 
         Return bm
     End Function
@@ -340,6 +342,7 @@ Module Common
         Try
             Dim R As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Notepad", True)
             R.SetValue("fWrap", 0)
+            R.Close()
         Catch e As Exception
 
         End Try
@@ -432,7 +435,7 @@ Module Common
             sHr = String.Empty
             sMin = String.Empty
             sSec = String.Empty
-            Sec = CInt(Round(TotalSeconds Mod 60)) '                     Get number of seconds
+            Sec = CInt(Round(TotalSeconds) Mod 60) '                     Get number of seconds
             Min = CInt((Round(TotalSeconds) \ 60) Mod 60)  '           Get number of minutes
             Hr = CInt((Round(TotalSeconds) \ 3600) Mod 24) '           Get number of hours
             ' Days are whole 24-hour blocks of the rounded total. 90061 seconds is 25 hours, so
@@ -509,7 +512,7 @@ Module Common
                 Return "0"
             End If
 
-            dblVal = ParseDoubleInvariant(dblVal.ToString)
+            dblVal = ParseDoubleInvariant(dblVal.ToString(Globalization.CultureInfo.InvariantCulture))
             Dim sRUCs As String = String.Empty
 
             Select Case dblVal
@@ -654,6 +657,7 @@ Module Common
             End Select
 
         Catch exe1 As InvalidOperationException
+            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
             Return Nothing
 
         Catch ex As Exception
@@ -698,8 +702,8 @@ Module Common
 
     ''' <summary>
     ''' Runs a query through a data reader and returns a new DataSet with one table per result set,
-    ''' also stored in workSet. GlobalSqlException is not cleared on entry here, so callers that
-    ''' check it afterwards clear it themselves, as RetrieveSQLVersion and GetSQLVersion do.
+    ''' also stored in workSet. GlobalSqlException is cleared on entry and holds this query's
+    ''' SqlException, if any, afterwards.
     ''' </summary>
     Friend Function ReadData(ByVal sQueryName As String, ByVal queryString As String, ByVal connectionString As String, ByRef workSet As DataSet, ByVal featureTtile As String, ByVal tabGUID As String) As DataSet
         If sQueryName Is Nothing OrElse sQueryName.Length <= 0 Then
@@ -724,6 +728,10 @@ Module Common
         Dim workConnection As SqlConnection
         Dim workCommand As SqlCommand
         Dim workDataReader As SqlDataReader
+
+        ' Cleared first, as in ExecuteTheDamnQuery, so an error left by an earlier query is not
+        ' taken for this one's.
+        GlobalSqlException = Nothing
 
         Try
             workConnection = New SqlConnection(connectionString)
@@ -800,6 +808,7 @@ Module Common
             End Select
 
         Catch exe1 As InvalidOperationException
+            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
             Return Nothing
 
         Catch ex As Exception
@@ -970,9 +979,10 @@ Module Common
 
     ''' <summary>
     ''' Reads the major version from a name such as "mytempserver_new (SQL-9.00.3239)": it takes the
-    ''' text between the first dash and the first dot, here "9". Returns 0 for Nothing, for a dash
-    ''' or dot at position 0, and for text that is not a positive number. Non-numeric text makes
-    ''' CInt throw, since And evaluates both sides, and the general handler then returns 0.
+    ''' text between the first dash after the last "(" and the next dot, here "9", so a dash or dot
+    ''' in the name itself does not count. Returns 0 for Nothing, for a dash or dot at position 0,
+    ''' and for text that is not a positive number. Non-numeric text makes CInt throw, since And
+    ''' evaluates both sides, and the general handler then returns 0.
     ''' </summary>
     Friend Function GetVersion(ByVal Server As String) As Integer
         'Assume \r and \n already removed
@@ -987,13 +997,13 @@ Module Common
             End If
             numericVal = 0
 
-            iDash = Server.IndexOf("-", StringComparison.OrdinalIgnoreCase)
+            iDash = Server.IndexOf("-", Math.Max(0, Server.LastIndexOf("(")), StringComparison.OrdinalIgnoreCase)
 
             If iDash = 0 Then
                 Return 0
             End If
 
-            iDot = Server.IndexOf(".", StringComparison.OrdinalIgnoreCase)
+            iDot = Server.IndexOf(".", Math.Max(0, iDash), StringComparison.OrdinalIgnoreCase)
 
             If iDot = 0 Then
                 Return 0
@@ -1068,7 +1078,7 @@ Module Common
             ds = ReadData("ver", sTooltipSQLVer, _
                         sConnectionString, ds, "", "")
 
-            ' Cleared right after it is read, because ReadData does not clear it on entry.
+            ' Cleared right after it is read, so the error does not linger for other code.
             If Not GlobalSqlException Is Nothing Then
                 GlobalSqlException = Nothing
                 Return "200"

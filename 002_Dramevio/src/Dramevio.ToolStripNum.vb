@@ -64,7 +64,7 @@ Public Class ToolStripNum
         Return ctrl
     End Function
 
-    <DefaultValue(0)> _
+    <DefaultValue(5)> _
  Public Property Value() As Integer
         Get
             Return Convert.ToInt32(KryptonNumericUpDown.Value)

@@ -20,7 +20,7 @@ Module TreeSupport
             If pos > 0 Then
                 ' For example, "SRV (12)" gives pos 4 and the name "SRV". Nodes without "(" are
                 ' searched as subgroups.
-                nodeText = n.Text.Substring(0, pos - 1).Trim
+                nodeText = n.Text.Substring(0, pos).Trim
                 If String.Equals(nodeText, name, StringComparison.OrdinalIgnoreCase) = True Then
                     isUnique = True
                     Return isUnique

@@ -19,18 +19,20 @@ Module SaveDataGridToHTML
     ''' </summary>
     Friend Sub SaveDataGridContentsToHTMLNew(ByVal dt As DataTable, ByVal fn As String, ByVal reportname As String, ByVal Show As Boolean, ByVal iStyle As Short)
 
-        If dt Is Nothing Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
-        If fn = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
-        If reportname = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
+        If dt Is Nothing Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
+        If fn = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
+        If reportname = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
 
+        Dim fs As FileStream = Nothing
+        Dim w As StreamWriter = Nothing
         Try
 
             ' Colons are stripped because the name is joined under tempbin, and a Windows file
             ' name cannot hold a colon. For example, "report 12:30.htm" becomes "report 1230.htm".
             fn = Regex.Replace(fn, ":", "")
 
-            Dim fs As New FileStream(sAppPAth & "\tempbin\" & fn, FileMode.Create)
-            Dim w As New StreamWriter(fs)
+            fs = New FileStream(sAppPAth & "\tempbin\" & fn, FileMode.Create)
+            w = New StreamWriter(fs)
 
             w.AutoFlush = True
 
@@ -53,6 +55,10 @@ Module SaveDataGridToHTML
         Catch ex As IOException
             mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
 
+        Finally
+            ' Closing again after the Close calls above does nothing; after an error it frees the file.
+            If w IsNot Nothing Then w.Close()
+            If fs IsNot Nothing Then fs.Close()
         End Try
 
     End Sub

@@ -73,6 +73,7 @@ Public Class ServiceStatusChecker
 												_table.Rows.Add(row)
 										 End If
 								Next
+								For Each sc As ServiceController In arrServices : sc.Dispose() : Next
 								Array.Clear(arrServices, 0, 0)
 								If blnError Then Exit For
 						Next
@@ -128,10 +129,10 @@ Public Class ServiceStatusChecker
 		''' </summary>
 		Private Function GetServiceStatus(ByVal strServiceName As String, ByVal box As String) As ServiceControllerStatus
 				Try
-						Dim controller As New ServiceController(strServiceName, box)
-						Dim status As ServiceControllerStatus = controller.Status
-						controller.Dispose()
-						Return status
+						Using controller As New ServiceController(strServiceName, box)
+								Dim status As ServiceControllerStatus = controller.Status
+								Return status
+						End Using
 				Catch ex As System.ComponentModel.Win32Exception
 						blnError = True
 						_ErrorString = ex.Message

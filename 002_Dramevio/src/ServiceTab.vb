@@ -73,6 +73,7 @@ Public Class ServiceTab
 
         ServiceGrid.DataSource = MyServiceChecker.LoadServices
         If MyServiceChecker.HasError And MyServiceChecker.ErrorString <> "" Then
+            Timer1.Enabled = False
             MessageBox.Show(MyServiceChecker.ErrorString)
             AllStop(MyServiceChecker.ErrorString)
             Exit Sub
@@ -126,6 +127,7 @@ Public Class ServiceTab
         blnColorize = Not (CUInt(tbColorize.CheckState) = 0)
         ServiceGrid.DataSource = MyServiceChecker.LoadServices
         If MyServiceChecker.HasError And Not String.IsNullOrEmpty(MyServiceChecker.ErrorString) Then
+            Timer1.Enabled = False
             MessageBox.Show(MyServiceChecker.ErrorString)
             AllStop("Colorizer Error")
             Exit Sub
@@ -138,6 +140,8 @@ Public Class ServiceTab
 
         ServiceGrid.DataSource = MyServiceChecker.LoadServices
         If MyServiceChecker.HasError And Not String.IsNullOrEmpty(MyServiceChecker.ErrorString) Then
+            ' Stopped before the box, so no further tick opens another box while it is up.
+            Timer1.Enabled = False
             MessageBox.Show(MyServiceChecker.ErrorString)
             AllStop(MyServiceChecker.ErrorString)
         End If

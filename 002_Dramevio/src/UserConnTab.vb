@@ -216,6 +216,8 @@ Public Class UserConnTab
             isExecuting = True ' Note that we're executing.
 
             If mBkWorkerEx.CancellationPending Then 'Stop immediately if cancelling
+                cn.Close()
+                isExecuting = False
                 Return False
             End If
             ' Create an asynchronous callback, which will re-check the
@@ -240,6 +242,8 @@ Public Class UserConnTab
             If Not (cn Is Nothing) Then ' Make sure we close any open connections.
                 cn.Close()
             End If
+            ' No read was started, so no callback will clear the flag.
+            isExecuting = False
 
         End Try
 
@@ -272,9 +276,12 @@ Public Class UserConnTab
                 Invoke(mCallback, reader)
             Catch exSql As SqlException
                 GlobalSqlException = exSql
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Error: " & GetSQLError(exSql))
+                If Not IsDisposed Then Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Error: " & GetSQLError(exSql))
             Catch ex As Exception
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Error: " & ex.Message)
+                ' The tab may have closed while the query ran: then the reader is closed here and
+                ' there is no status line left to show the error in.
+                If reader IsNot Nothing Then reader.Close()
+                If Not IsDisposed Then Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Error: " & ex.Message)
             End Try
         Finally
             ' Cleared in Finally whether the read succeeded or failed; otherwise KickOff would

@@ -70,7 +70,7 @@ Partial Public Class frmMain
             End If
 
         Catch ex As System.NullReferenceException
-
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
         Finally
             System.Windows.Forms.Cursor.Current = Cursors.Default
             Panel0.Text = "Ready..."
@@ -95,9 +95,9 @@ Partial Public Class frmMain
 
             Try
                 ' Places the menu at the right edge of the tree header group, 80 pixels below its
-                ' top.
+                ' top; the menu takes a point on the screen.
                 Dim ctxPoint As New Point(khgServerTRee.Right, khgServerTRee.Top + 80)
-                ctxServerTree.Show(ctxPoint)
+                ctxServerTree.Show(khgServerTRee.Parent.PointToScreen(ctxPoint))
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show(ex.ToString())
             End Try
@@ -443,7 +443,7 @@ Partial Public Class frmMain
                     Case "CPU Monitor"
                         AddNewCPUTab(mTagString, ServerName, nSelectedNode.ConnectionString, Nothing, 999, False)
                     Case Else
-                        If nSelectedNode.Tag Is "ss" Then
+                        If "ss".Equals(nSelectedNode.Tag) Then
                             Panel0.Text = "Last Action on: " + nSelectedNode.Text
                         End If
                 End Select

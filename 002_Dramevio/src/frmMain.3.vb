@@ -24,7 +24,8 @@ End Sub
 
 Private Sub mnuCloseAllBut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCloseAllBut.Click
   ' Passes the active document's hash code, and CloseAllTabs disposes every document whose hash
-  ' code differs. This needs an active document.
+  ' code differs. With no active document there is nothing to keep or close.
+  If Me.SandDockManager1.ActiveTabbedDocument Is Nothing Then Return
   Me.CloseAllTabs(Me.SandDockManager1.ActiveTabbedDocument.GetHashCode)
 End Sub
 
@@ -74,7 +75,8 @@ Private Sub PreferncesToolStripMenuItem_Click(ByVal sender As System.Object, ByV
     tmpDlg.Dispose()
 
   Catch ex As Exception
-
+    mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    If tmpDlg IsNot Nothing Then tmpDlg.Dispose()
   Finally
     ' Runs in Finally so settings are re-read whether or not the dialog threw.
     Common.ReadRegSetParams()
@@ -227,7 +229,7 @@ Private Sub Tile(ByVal TileHow As String)
       For i As Integer = 0 To row - 1
         Dim implantSplitLSW As New TD.SandDock.SplitLayoutSystem
 
-        implantSplitLSW.SplitMode = System.Windows.Forms.Orientation.Horizontal
+        implantSplitLSW.SplitMode = System.Windows.Forms.Orientation.Vertical
         For j As Integer = 0 To col - 1
           ' Fills row by row at index i * col + j and skips slots past the last document. For
           ' example, 5 documents give 2 rows and 3 columns, so the second row holds indexes 3 and
@@ -481,6 +483,8 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
       System.Windows.Forms.Cursor.Current = Cursors.Default
       If Not tmpRegDlg Is Nothing Then tmpRegDlg.Dispose()
     End Try
+  Else
+    tmpRegDlg.Dispose()
   End If
 End Sub
 

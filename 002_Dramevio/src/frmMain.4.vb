@@ -173,6 +173,7 @@ Partial Public Class frmMain
             .EndUpdate()
 
         End With
+        Return True
 
     End Function
 
@@ -369,7 +370,8 @@ Partial Public Class frmMain
         Catch uex As UnauthorizedAccessException
             Return True
         End Try
-
+        ' No c7f folder yet, as on a fresh install: nothing has been saved.
+        Return True
 
     End Function
 

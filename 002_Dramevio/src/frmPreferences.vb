@@ -188,6 +188,7 @@ Public Class frmPreferences
         gr.FillRectangle(brush, New RectangleF(0, 0, _
             Panel1.Width, Panel1.Height))
         gr.Dispose()
+        brush.Dispose()
     End Sub
 
     Private Sub chkGlobalDefault_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkGlobalDefault.CheckedChanged
@@ -376,10 +377,9 @@ Public Class frmPreferences
     Private Function GetRandomWord() As String
         If Not htWlist Is Nothing AndAlso htWlist.Count > 0 Then
             Dim iX As Integer
-            ' Only keys 0 to 100 are drawn, so the key picked must exist in htWlist for ToString
-            ' to have an item.
+            ' Only keys 0 to 100 are drawn; a key that a blank line left unused gives Nothing.
             iX = RandomNumber(0, 100)
-            Return htWlist.Item(iX).ToString
+            Return CStr(htWlist.Item(iX))
         Else
 
         End If
@@ -405,11 +405,12 @@ Public Class frmPreferences
                     If ndx > 271 Then
                         Exit Do
                     End If
-                    If IsDBNull(sr.ReadLine) OrElse sr.ReadLine Is Nothing Then
+                    ' One line is read a pass, so key n holds line n + 1 of the file.
+                    sTmp = sr.ReadLine
+                    If IsDBNull(sTmp) OrElse sTmp Is Nothing Then
                         sTmp = "cat rack"
                         htWlist.Add(ndx, sTmp.ToString.Trim)
                     Else
-                        sTmp = sr.ReadLine
                         If Not sTmp Is Nothing AndAlso sTmp.Length > 0 Then
                             ' Keys follow the loop counter, so a blank line leaves its key unused.
                             htWlist.Add(ndx, sTmp.ToString.Trim)

@@ -11,7 +11,8 @@ Public Class zNode
     ' This constructor is needed during deserialization of an instance
     ' of this class.
     Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
-        MyBase.New()
+        ' The base restores the TreeNode state (text, children) from the same info.
+        MyBase.New(info, context)
         ' The key names read here must match those written in GetObjectData and Serialize.
         ' GetInt32 and GetString throw a SerializationException when a key is absent.
         _MajorVersion = info.GetInt32("_MajorVersion")

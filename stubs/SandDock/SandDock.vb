@@ -169,8 +169,7 @@ Namespace TD.SandDock
     Inherits ControlLayoutSystem
   End Class
 
-  ''' <summary>Lays its layout systems side by side (SplitMode Vertical) or stacked (Horizontal).
-  ''' A split inside a split of the same SplitMode runs across it, so nested splits make rows.</summary>
+  ''' <summary>Lays its layout systems side by side (SplitMode Vertical) or stacked (Horizontal).</summary>
   Public Class SplitLayoutSystem
     Inherits LayoutSystemBase
     Friend ReadOnly L As New List(Of LayoutSystemBase)
@@ -298,7 +297,7 @@ Namespace TD.SandDock
 
     Friend Sub Relayout()
       If IsDisposed OrElse Disposing OrElse root Is Nothing Then Return
-      Dim v = Build(root, Nothing)
+      Dim v = Build(root)
       SuspendLayout()
       For Each c In Controls.Cast(Of Control).ToList
         If c IsNot v AndAlso Not TypeOf c Is DockControl Then Controls.Remove(c)
@@ -309,7 +308,7 @@ Namespace TD.SandDock
     End Sub
 
     ' Makes (or reuses) the control that shows a layout system and its children.
-    Private Function Build(l As LayoutSystemBase, across As Orientation?) As Control
+    Private Function Build(l As LayoutSystemBase) As Control
       Dim g = TryCast(l, ControlLayoutSystem)
       If g IsNot Nothing Then
         If g.View Is Nothing Then g.View = New GroupView(g)
@@ -317,13 +316,12 @@ Namespace TD.SandDock
         Return g.View
       End If
       Dim s = CType(l, SplitLayoutSystem)
-      If s.L.Count = 1 Then Return Build(s.L(0), across)
+      If s.L.Count = 1 Then Return Build(s.L(0))
       Dim m = s.SplitMode
-      If across.HasValue AndAlso across.Value = m Then m = If(m = Orientation.Vertical, Orientation.Horizontal, Orientation.Vertical)
       If s.View Is Nothing Then s.View = New SplitView
       Dim sv = CType(s.View, SplitView)
       sv.Mode = m
-      Dim views = s.L.Select(Function(k) Build(k, m)).ToList
+      Dim views = s.L.Select(Function(k) Build(k)).ToList
       sv.SuspendLayout()
       For Each c In sv.Controls.Cast(Of Control).ToList
         If Not views.Contains(c) Then sv.Controls.Remove(c)
