@@ -317,10 +317,9 @@ Namespace TD.SandDock
       End If
       Dim s = CType(l, SplitLayoutSystem)
       If s.L.Count = 1 Then Return Build(s.L(0))
-      Dim m = s.SplitMode
       If s.View Is Nothing Then s.View = New SplitView
       Dim sv = CType(s.View, SplitView)
-      sv.Mode = m
+      sv.Mode = s.SplitMode
       Dim views = s.L.Select(Function(k) Build(k)).ToList
       sv.SuspendLayout()
       For Each c In sv.Controls.Cast(Of Control).ToList
