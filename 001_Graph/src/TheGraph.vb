@@ -39,7 +39,7 @@ Partial Public Class TheGraph
     Private GraphPoint As Single
     <NonSerialized()> Private YPen As New Pen(cGraphLineColor, 1)
     <NonSerialized()> Private GLPen As New Pen(cGridColor, 1)
-    Private bottomVAlue As Integer = 1
+    Private bottomValue As Integer = 1
     ''' <summary>
     ''' This is the top of the plotting scale. Readings above it map to negative y, above the
     ''' visible area.
@@ -151,7 +151,7 @@ Partial Public Class TheGraph
         End Get
         Set(ByVal Value As GraphStyleEnum)
             If Value = GraphStyle Then Return
-            _GraphStyle = If((Value = GraphStyleEnum.Line), True, False)
+            _GraphStyle = (Value = GraphStyleEnum.Line)
         End Set
     End Property
 
@@ -214,7 +214,7 @@ Partial Public Class TheGraph
 
 #End Region
 
-    Private Sub HeartBeatGraph_Paint(ByVal sender As Object, _
+    Private Sub TheGraph_Paint(ByVal sender As Object, _
                                       ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' Any failure while painting is stored in ErrorString with the method name. It is not
@@ -240,10 +240,10 @@ Partial Public Class TheGraph
 
             GLPen.Color = cGridColor
             '' Compare Grid color with the GraphBackground coloiur
-            Dim strbackColor As String = Me.BackColor.Name.ToString
+            Dim strbackColor As String = Me.BackColor.Name
             ' The grid is drawn only when its color name differs from BackColor's name.
             ' String.Compare then returns nonzero, which converts to True.
-            Dim strgridColor As String = GLPen.Color.Name.ToString
+            Dim strgridColor As String = GLPen.Color.Name
 
             ' Horisontale linjer
             If String.Compare(strbackColor, strgridColor, True, Globalization.CultureInfo.InvariantCulture) Then
@@ -264,7 +264,7 @@ Partial Public Class TheGraph
             ' The 5 px margin keeps a reading at MaxValue off the very top row.
             Dim hoyde As Integer = Me.Height - 5
             ' This is reset on every paint, so the scale's denominator is always MaxValue - 2.
-            bottomVAlue = 2
+            bottomValue = 2
 
 
             Dim x2 As Integer = 0
@@ -286,12 +286,12 @@ Partial Public Class TheGraph
 
                     ' Each sample sits 2 px left of the next, with the newest at the right edge. Y
                     ' is scaled so MaxValue is at the top: with Height 105 (hoyde 100), MaxValue
-                    ' 100 and bottomVAlue 2, a reading of 51 maps to 100*49/98 = 50.
+                    ' 100 and bottomValue 2, a reading of 51 maps to 100*49/98 = 50.
                     e.Graphics.DrawLine(YPen, _
                                          Me.Width - (2 * (values.Count - i)), _
-                                         CInt(((hoyde * (MaxValue - CInt(values(i)))) / (MaxValue - bottomVAlue))), _
+                                         CInt(((hoyde * (MaxValue - CInt(values(i)))) / (MaxValue - bottomValue))), _
                                          Me.Width - (2 * (values.Count - i + 1)), _
-                                         CInt(((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomVAlue))))
+                                         CInt(((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomValue))))
 
 
 
@@ -303,23 +303,23 @@ Partial Public Class TheGraph
                     YPen.Width = 2
 
                     x1 = Me.Width - (2 * (values.Count - i + 1))
-                    y1 = CInt((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomVAlue))
+                    y1 = CInt((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomValue))
                     x2 = Me.Width - (2 * (values.Count - i + 1))
-                    y2 = CInt((hoyde * (MaxValue - CInt(values(i - 1))) / (MaxValue - bottomVAlue)))
+                    y2 = CInt((hoyde * (MaxValue - CInt(values(i - 1))) / (MaxValue - bottomValue)))
 
                     e.Graphics.DrawBezier(YPen, _
-                                         CSng(x1), CSng(y1), _
-                                         CSng(x2), CSng(y2), _
-                                         CSng(x1 + 3), CSng(y1 - 3), _
-                                         CSng(x1 + 4), CSng(y1 - 10))
+                                         x1, y1, _
+                                         x2, y2, _
+                                         x1 + 3, y1 - 3, _
+                                         x1 + 4, y1 - 10)
 
                 Else
                     YPen.Width = 1
                     e.Graphics.DrawLine(YPen, _
                                          Me.Width - (2 * (values.Count - i)), _
-                                         CInt(((hoyde * (MaxValue - CInt(values(i)))) / (MaxValue - bottomVAlue))), _
+                                         CInt(((hoyde * (MaxValue - CInt(values(i)))) / (MaxValue - bottomValue))), _
                                          Me.Width - (2 * (values.Count - i + 1)), _
-                                         CInt(((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomVAlue))))
+                                         CInt(((hoyde * (MaxValue - CInt(values(i - 1)))) / (MaxValue - bottomValue))))
                 End If
 
             Next
@@ -338,7 +338,7 @@ Partial Public Class TheGraph
                     ' The timestamp is drawn at half the control height, starting at the marker's
                     ' x.
                     Dim loc As Point = New Point(mPosition, Convert.ToInt32((Me.Height / 2)))
-                    TextRenderer.DrawText(e.Graphics, mTimeStamp.ToString, _font, loc, Color.Coral)
+                    TextRenderer.DrawText(e.Graphics, mTimeStamp, _font, loc, Color.Coral)
                     e.Graphics.DrawLine(pen, mPosition, 1, mPosition, Me.Height - 1)
                 Else
 
@@ -347,7 +347,7 @@ Partial Public Class TheGraph
                     ' branch above starts a new marker.
                     mPosition = Me.Width - (2 * (MoveList.Count - 1))
                     Dim loc2 As Point = New Point(mPosition, Convert.ToInt32((Me.Height / 2)))
-                    TextRenderer.DrawText(e.Graphics, mTimeStamp.ToString, _font, loc2, Color.Coral)
+                    TextRenderer.DrawText(e.Graphics, mTimeStamp, _font, loc2, Color.Coral)
                     e.Graphics.DrawLine(pen, mPosition, 1, mPosition, Me.Height - 1)
 
                 End If
@@ -359,10 +359,10 @@ Partial Public Class TheGraph
 
         Catch om As OutOfMemoryException
             '' THrown if memory is low
-            _ErrorString = om.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+            _ErrorString = om.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name
         Catch ex As Exception
             '' Exception .....
-            _ErrorString = ex.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+            _ErrorString = ex.ToString + " " + System.Reflection.MethodBase.GetCurrentMethod().Name
         Finally
             If Not e.Graphics Is Nothing Then
                 e.Graphics.Flush()
@@ -392,11 +392,11 @@ Partial Public Class TheGraph
             MoveList.Add(1)
 
         Catch ae As ArithmeticException
-            _ErrorString = ae.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+            _ErrorString = ae.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name
         Catch ne As NullReferenceException
-            _ErrorString = ne.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+            _ErrorString = ne.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name
         Catch ex As Exception
-            _ErrorString = ex.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString
+            _ErrorString = ex.Message + " " + System.Reflection.MethodBase.GetCurrentMethod().Name
         End Try
 
 
