@@ -200,18 +200,18 @@ Public Class ServerListTests
     End Sub
 
     <Fact>
-    Public Sub IsNodeUniqueFindsANameInTheTreeAndItsGroups()
+    Public Sub NodeNameExistsFindsANameInTheTreeAndItsGroups()
         Dim root As New zNode With {.Text = "SQL Servers"}
-        Assert.False(TreeSupport.IsNodeUnique(root, "SRV1"))
+        Assert.False(TreeSupport.NodeNameExists(root, "SRV1"))
         root.Nodes.Add(New zNode With {.Text = "SRV1 (10.0.1600.22)"})
         Dim group As New zNode With {.Text = "Group"}
         group.Nodes.Add(New zNode With {.Text = "127.0.0.1,1433 (9.00.1)"})
         root.Nodes.Add(group)
-        Assert.True(TreeSupport.IsNodeUnique(root, "srv1"))
-        Assert.True(TreeSupport.IsNodeUnique(root, "127.0.0.1,1433"))
-        Assert.False(TreeSupport.IsNodeUnique(root, "SRV"))
-        Assert.False(TreeSupport.IsNodeUnique(root, "Group"))
-        Assert.False(TreeSupport.IsNodeUnique(root, Nothing))
+        Assert.True(TreeSupport.NodeNameExists(root, "srv1"))
+        Assert.True(TreeSupport.NodeNameExists(root, "127.0.0.1,1433"))
+        Assert.False(TreeSupport.NodeNameExists(root, "SRV"))
+        Assert.False(TreeSupport.NodeNameExists(root, "Group"))
+        Assert.False(TreeSupport.NodeNameExists(root, Nothing))
     End Sub
 
     <Fact>

@@ -16,13 +16,11 @@ Partial Public Class TreeViewDataAccess
         Public Sub PopulateTree(ByVal treeview As TreeView)
             ' Nodes are appended to whatever the tree already holds; nothing is cleared first.
             If Nodes Is Nothing OrElse Nodes.Length = 0 Then Return
-            Dim newNode As zNode = Nothing
             ' BeginUpdate holds off repainting until EndUpdate, so a large tree is drawn once.
             treeview.BeginUpdate()
             Dim i As Integer = 0
             For i = 0 To Nodes.Length - 1
-                newNode = Nodes(i).ToTreeNode()
-                treeview.Nodes.Add(newNode)
+                treeview.Nodes.Add(Nodes(i).ToTreeNode())
             Next
             treeview.EndUpdate()
         End Sub
@@ -70,7 +68,7 @@ Partial Public Class TreeViewDataAccess
 
         ' Invariant culture keeps the XML text the same whatever the current culture is.
         Dim writer As New StringWriter(System.Globalization.CultureInfo.InvariantCulture)
-        Dim ss As String = String.Empty
+        Dim ss As String
 
         serializer.Serialize(writer, New TreeViewDataAccess.TreeViewData(cTreeView))
         ss = writer.ToString()

@@ -6,7 +6,6 @@ Imports System.Reflection
 Imports System.Data.SqlClient
 Imports ComponentFactory.Krypton.Toolkit
 Imports System.Runtime.Serialization.Formatters.Binary
-Imports SQB.Extensions
 Imports TD.SandDock
 
 

@@ -18,7 +18,7 @@ Partial Public Class frmMain
     Friend WithEvents kryptonPaletteOffice2007Black As ComponentFactory.Krypton.Toolkit.KryptonPalette
     Friend WithEvents kryptonPaletteSparklePurple As ComponentFactory.Krypton.Toolkit.KryptonPalette
     Friend WithEvents kryptonPaletteSparkleOrange As ComponentFactory.Krypton.Toolkit.KryptonPalette
-    Friend WithEvents khgServerTRee As ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup
+    Friend WithEvents khgServerTree As ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup
     Private WithEvents bsServerTree As ComponentFactory.Krypton.Toolkit.ButtonSpecHeaderGroup
     Private WithEvents ctxServerTree As ComponentFactory.Krypton.Toolkit.KryptonContextMenu
     Friend WithEvents KryptonContextMenuItems1 As ComponentFactory.Krypton.Toolkit.KryptonContextMenuItems
@@ -51,7 +51,7 @@ Partial Public Class frmMain
             CType(ToolStripManager.Renderer, ToolStripProfessionalRenderer).RoundedEdges = False
             Cursor.Current = Cursors.Default
         Catch exp As InvalidCastException
-            ErrHandler(exp, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            ErrHandler(exp, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
     End Sub 'New
 
@@ -85,7 +85,7 @@ Partial Public Class frmMain
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.imgLst_meta = New System.Windows.Forms.ImageList(Me.components)
         Me.XTree = New System.Windows.Forms.TreeView()
-        Me.khgServerTRee = New ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup()
+        Me.khgServerTree = New ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup()
         Me.bsServerTree = New ComponentFactory.Krypton.Toolkit.ButtonSpecHeaderGroup()
         Me.ctxServerTree = New ComponentFactory.Krypton.Toolkit.KryptonContextMenu()
         Me.KryptonContextMenuItems1 = New ComponentFactory.Krypton.Toolkit.KryptonContextMenuItems()
@@ -200,12 +200,12 @@ Partial Public Class frmMain
         'bsServerTree opens ctxServerTree
         Me.bsServerTree.Text = "Servers"
         Me.bsServerTree.KryptonContextMenu = Me.ctxServerTree
-        'khgServerTRee
-        Me.khgServerTRee.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.khgServerTRee.Name = "khgServerTRee"
-        Me.khgServerTRee.ValuesPrimary.Heading = "Server Tree"
-        Me.khgServerTRee.ButtonSpecs.Add(Me.bsServerTree)
-        Me.khgServerTRee.Panel.Controls.Add(Me.XTree)
+        'khgServerTree
+        Me.khgServerTree.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.khgServerTree.Name = "khgServerTree"
+        Me.khgServerTree.ValuesPrimary.Heading = "Server Tree"
+        Me.khgServerTree.ButtonSpecs.Add(Me.bsServerTree)
+        Me.khgServerTree.Panel.Controls.Add(Me.XTree)
         'menus
         Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.PreferncesToolStripMenuItem, Me.ToolStripSeparator7, Me.SaveLayoutToolStripMenuItem1, _
                 Me.SetLayoutToolStripMenuItem1, Me.ToolStripSeparator9, Me.CloseAllTabsToolStripMenuItem, Me.ToolStripSeparator8, Me.mnuExit})
@@ -253,7 +253,7 @@ Partial Public Class frmMain
         Me.dcwObjTree.Text = "Server Tree"
         Me.dcwObjTree.TabText = "Server Tree"
         Me.dcwObjTree.Size = New System.Drawing.Size(250, 600)
-        Me.dcwObjTree.Controls.Add(Me.khgServerTRee)
+        Me.dcwObjTree.Controls.Add(Me.khgServerTree)
         Me.dcwObjTree.OpenDocked(TD.SandDock.ContainerDockLocation.Left)
         Me.Controls.Add(Me.MenuStrip1)
         Me.Controls.Add(Me.StatusStrip1)

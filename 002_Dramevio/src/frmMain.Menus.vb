@@ -37,7 +37,7 @@ Private Sub mnuClose_Click(ByVal sender As System.Object, ByVal e As System.Even
     Me.SandDockManager1.ActiveTabbedDocument.Close()
 
   Catch nEx As NullReferenceException
-    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
   End Try
 End Sub
@@ -75,7 +75,7 @@ Private Sub PreferncesToolStripMenuItem_Click(ByVal sender As System.Object, ByV
     tmpDlg.Dispose()
 
   Catch ex As Exception
-    mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
     If tmpDlg IsNot Nothing Then tmpDlg.Dispose()
   Finally
     ' Runs in Finally so settings are re-read whether or not the dialog threw.
@@ -103,7 +103,7 @@ Private Sub SandDockManager1_DockControlActivated(ByVal sender As Object, ByVal 
   If TypeOf e.DockControl Is TD.SandDock.TabbedDocument Then
     If Me.SandDockManager1.Documents.Length > 0 Then
       ' Only document tabs update the status text, not tool windows.
-      Me.Panel0.Text = e.DockControl.TabText.ToString
+      Me.Panel0.Text = e.DockControl.TabText
     End If
   End If
 End Sub
@@ -142,13 +142,13 @@ Private Sub SandDockManager1_ShowActiveFilesList(ByVal sender As Object, ByVal e
     cm.Show(e.Control, e.Position)
 
   Catch nEx As NullReferenceException
-    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
   Catch ioEx As IndexOutOfRangeException
-    mxErrorHandler.ErrHandler(ioEx, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    mxErrorHandler.ErrHandler(ioEx, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
   Catch aEx As ArithmeticException
-    mxErrorHandler.ErrHandler(aEx, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+    mxErrorHandler.ErrHandler(aEx, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
   End Try
 End Sub
@@ -185,11 +185,11 @@ Private Sub Tile(ByVal TileHow As String)
     If Me.SandDockManager1.Documents Is Nothing OrElse Me.SandDockManager1.Documents.Length = 0 Then Return
     dd = Me.SandDockManager1.ActiveTabbedDocument
     'open all
-    For Each dLSWManager As TD.SandDock.TabbedDocument In Me.SandDockManager1.Documents
+    For Each tdd As TD.SandDock.TabbedDocument In Me.SandDockManager1.Documents
       ' Docks every document next to the active one so they all share the container that is read
       ' on the next line.
-      If dLSWManager IsNot dd Then dLSWManager.DockNextTo(dd)
-    Next dLSWManager
+      If tdd IsNot dd Then tdd.DockNextTo(dd)
+    Next tdd
 
     ContainerMain = Me.SandDockManager1.ActiveTabbedDocument.LayoutSystem.DockContainer
 
@@ -260,10 +260,10 @@ Private Sub Tile(ByVal TileHow As String)
       tddSaved = Nothing
     End If
   Catch ex As InvalidCastException
-    mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ae As ArithmeticException
-    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   End Try
 End Sub
@@ -272,9 +272,7 @@ Private Sub CloseAllTabs(ByVal tdHashCode As Integer)
   Dim dd As TD.SandDock.TabbedDocument
   Try
     If Not Me.SandDockManager1.Documents Is Nothing And Me.SandDockManager1.Documents.Length > 0 Then
-      For Each dControl As TD.SandDock.TabbedDocument In Me.SandDockManager1.Documents
-        dd = CType(dControl, TD.SandDock.TabbedDocument)
-
+      For Each dd In Me.SandDockManager1.Documents
         ' Keeps only the document whose hash code matches the argument.
         If Not dd.GetHashCode.Equals(tdHashCode) Then dd.Dispose()
       Next
@@ -303,7 +301,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
        MessageBoxButtons.OK, _
        MessageBoxIcon.Hand, _
        MessageBoxDefaultButton.Button1, _
-       DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+       Common.GetMessageBoxOptions)
         Exit Sub 'it gets to finally so no need to clean up here
       End If
 
@@ -314,7 +312,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
        MessageBoxButtons.OK, _
        MessageBoxIcon.Hand, _
        MessageBoxDefaultButton.Button1, _
-       DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+       Common.GetMessageBoxOptions)
         Exit Sub
       End If
 
@@ -324,13 +322,13 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
         If Me.XTree.Nodes.Count > 0 Then
           ' A True result is treated as a clash with an existing server, and the add stops. Only
           ' the first top-level node is passed in.
-          If TreeSupport.IsNodeUnique(CType(Me.XTree.Nodes(0), zNode), server) Then
+          If TreeSupport.NodeNameExists(CType(Me.XTree.Nodes(0), zNode), server) Then
             MessageBox.Show("Server names must be unique", _
             "Duplicate Server Name Warning", _
             MessageBoxButtons.OK, _
             MessageBoxIcon.Hand, _
             MessageBoxDefaultButton.Button1, _
-            DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+            Common.GetMessageBoxOptions)
             Exit Sub
           End If
         Else
@@ -378,7 +376,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
        MessageBoxButtons.OK, _
        MessageBoxIcon.Hand, _
        MessageBoxDefaultButton.Button1, _
-       DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+       Common.GetMessageBoxOptions)
         End If
         Exit Sub
       End If
@@ -401,16 +399,16 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
        MessageBoxButtons.OK, _
        MessageBoxIcon.Hand, _
        MessageBoxDefaultButton.Button1, _
-       DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+       Common.GetMessageBoxOptions)
           Common.ErrCode = 0 : Exit Sub
 
         Case 18456
-          MessageBox.Show("Login failed for " & uid.ToString, _
+          MessageBox.Show("Login failed for " & uid, _
          "Connection Error 18456", _
          MessageBoxButtons.OK, _
          MessageBoxIcon.Hand, _
          MessageBoxDefaultButton.Button1, _
-         DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+         Common.GetMessageBoxOptions)
           Common.ErrCode = 0 : Exit Sub
 
         Case 18452
@@ -419,7 +417,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
          MessageBoxButtons.OK, _
          MessageBoxIcon.Hand, _
          MessageBoxDefaultButton.Button1, _
-         DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+         Common.GetMessageBoxOptions)
           Common.ErrCode = 0 : Exit Sub
       End Select
 
@@ -437,7 +435,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
          MessageBoxButtons.OK, _
          MessageBoxIcon.Hand, _
          MessageBoxDefaultButton.Button1, _
-         DirectCast(Common.GetMessageBoxOptions, MessageBoxOptions))
+         Common.GetMessageBoxOptions)
 
           Common.ErrCode = 0
         Case 80
@@ -454,7 +452,7 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
          MessageBoxButtons.OK, _
          MessageBoxIcon.Hand, _
          MessageBoxDefaultButton.Button1, _
-         DirectCast(Common.GetMessageBoxOptions(), MessageBoxOptions))
+         Common.GetMessageBoxOptions())
 
       End Select
 
@@ -468,16 +466,16 @@ Private Sub KryptonContextMenuItem2_Click(ByVal sender As System.Object, ByVal e
       End If
 
     Catch ioex As InvalidCastException
-      mxErrorHandler.ErrHandler(ioex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+      mxErrorHandler.ErrHandler(ioex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
     Catch aex As ArgumentOutOfRangeException
-      mxErrorHandler.ErrHandler(aex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+      mxErrorHandler.ErrHandler(aex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
     Catch iox As IndexOutOfRangeException
-      mxErrorHandler.ErrHandler(iox, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+      mxErrorHandler.ErrHandler(iox, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
     Catch sex As System.Data.SqlClient.SqlException
-      mxErrorHandler.ErrHandler(sex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+      mxErrorHandler.ErrHandler(sex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
     Finally
       System.Windows.Forms.Cursor.Current = Cursors.Default
@@ -503,13 +501,13 @@ Private Sub QuickLoadTree()
     Me.XTree.ResumeLayout(True)
 
   Catch nEx As NullReferenceException
-    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ae As AccessViolationException
-    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ioe As IOException
-    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name)
   End Try
 End Sub
 
@@ -543,10 +541,10 @@ Private Sub QuickSaveTreeList()
   Try
     ' An empty tree is never written, so the file keeps its last saved contents.
     If Me.XTree.Nodes Is Nothing OrElse Me.XTree.Nodes.Count = 0 Then Exit Sub
-    strTree = TreeViewDataAccess.SaveToHashTableTreeViewData(Me.XTree).ToString
+    strTree = TreeViewDataAccess.SaveToHashTableTreeViewData(Me.XTree)
     ' This path must name the same file as Common.SrvConfigPath, which QuickLoadTree reads. Both
     ' sides also use UnicodeEncoding.
-    strPath = (Common.sAppPAth & "\c7f\srvs.dat")
+    strPath = (Common.sAppPath & "\c7f\srvs.dat")
 
     If File.Exists(strPath) Then File.Delete(strPath)
     ' The tree text is encrypted with the MachineKey key type, and QuickLoadTree decrypts it with
@@ -554,17 +552,17 @@ Private Sub QuickSaveTreeList()
     My.Computer.FileSystem.WriteAllText(strPath, safeNativeMethods.Encrypt(safeNativeMethods.KeyType.MachineKey, strTree), False, u)
 
   Catch nEx As NullReferenceException
-    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ae As AccessViolationException
-    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ioe As IOException
-    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name)
   End Try
 End Sub
 
-Private Sub btnRemove_Click()
+Private Sub RemoveSelectedServer()
   Dim result As DialogResult
   Try
     ' Only nodes tagged "ss" can be removed, so the root node cannot be. A selected node with no
@@ -577,7 +575,7 @@ Private Sub btnRemove_Click()
       MessageBoxButtons.YesNo, _
       MessageBoxIcon.Question, _
       MessageBoxDefaultButton.Button2, _
-      CType(Common.GetMessageBoxOptions, MessageBoxOptions))
+      Common.GetMessageBoxOptions)
       If result = DialogResult.Yes Then
         Me.XTree.SelectedNode.Remove()
         Me.QuickSaveTreeList()
@@ -587,13 +585,13 @@ Private Sub btnRemove_Click()
     End If
 
   Catch nEx As NullReferenceException
-    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(nEx, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ae As AccessViolationException
-    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ae, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Catch ioe As IOException
-    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+    mxErrorHandler.ErrHandler(ioe, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
   Finally
     ' Reloads from the file in every case, including No and errors, so the tree on screen matches

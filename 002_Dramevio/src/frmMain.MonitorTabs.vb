@@ -70,7 +70,7 @@ Partial Public Class frmMain
             End If
 
         Catch ex As System.NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         Finally
             System.Windows.Forms.Cursor.Current = Cursors.Default
             Panel0.Text = "Ready..."
@@ -96,8 +96,8 @@ Partial Public Class frmMain
             Try
                 ' Places the menu at the right edge of the tree header group, 80 pixels below its
                 ' top; the menu takes a point on the screen.
-                Dim ctxPoint As New Point(khgServerTRee.Right, khgServerTRee.Top + 80)
-                ctxServerTree.Show(khgServerTRee.Parent.PointToScreen(ctxPoint))
+                Dim ctxPoint As New Point(khgServerTree.Right, khgServerTree.Top + 80)
+                ctxServerTree.Show(khgServerTree.Parent.PointToScreen(ctxPoint))
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show(ex.ToString())
             End Try
@@ -115,25 +115,24 @@ Partial Public Class frmMain
     ''' still gets focus back through the Finally block.
     ''' </summary>
     Public Sub AddNewUserConnTab(ByVal TabName As String, ByVal tag As String, ByVal s As String, ByVal sConnectionString As String, ByVal guidString As String, ByVal RefreshRate As Integer, FromSavedLayout As Boolean)
-        Dim tmpTab As TabbedDocument
         Try
             If TabName Is Nothing OrElse TabName.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("TabName is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("TabName is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If tag Is Nothing OrElse tag.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If s Is Nothing OrElse s.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If sConnectionString Is Nothing OrElse sConnectionString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
@@ -157,12 +156,10 @@ Partial Public Class frmMain
             ' Together with PersistState, this includes the tab in the serialized layout.
             SandDockManager1.SerializeTabbedDocuments = True
 
-            tmpTab = TheTabPage
-            tmpTab.Open(WindowOpenMethod.OnScreenActivate)
-            tmpTab = Nothing
+            TheTabPage.Open(WindowOpenMethod.OnScreenActivate)
 
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             dcwObjTree.Focus()
@@ -174,20 +171,19 @@ Partial Public Class frmMain
     ''' changed here.
     ''' </summary>
     Public Sub AddNewDatabaseActivityTab(ByVal mTagString As String, ByVal s As String, ByVal sConnectionString As String, ByVal guidString As String, ByVal RefreshRate As Integer, FromSavedLayout As Boolean)
-        Dim tmpTab As TabbedDocument
         Try
             If mTagString Is Nothing OrElse mTagString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If s Is Nothing OrElse s.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If sConnectionString Is Nothing OrElse sConnectionString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
@@ -206,11 +202,9 @@ Partial Public Class frmMain
 
             SandDockManager1.SerializeTabbedDocuments = True
 
-            tmpTab = TheTabPage
-            tmpTab.Open(WindowOpenMethod.OnScreenActivate)
-            tmpTab = Nothing
+            TheTabPage.Open(WindowOpenMethod.OnScreenActivate)
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             dcwObjTree.Focus()
@@ -221,26 +215,25 @@ Partial Public Class frmMain
     ''' Unlike the user connection tab, TabName is passed on to the BubbleTab constructor.
     ''' </summary>
     Public Sub AddNewBubbleTab(ByVal TabName As String, ByVal tag As String, ByVal s As String, ByVal sConnectionString As String, ByVal guidString As String, ByVal RefreshRate As Integer, FromSavedLayout As Boolean)
-        Dim tmpTab As TabbedDocument
         Try
 
             If TabName Is Nothing OrElse TabName.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("TabName is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("TabName is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If tag Is Nothing OrElse tag.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If s Is Nothing OrElse s.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If sConnectionString Is Nothing OrElse sConnectionString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
@@ -257,11 +250,9 @@ Partial Public Class frmMain
             TheTabPage.PersistState = True
             SandDockManager1.SerializeTabbedDocuments = True
 
-            tmpTab = TheTabPage
-            tmpTab.Open(WindowOpenMethod.OnScreenActivate)
-            tmpTab = Nothing
+            TheTabPage.Open(WindowOpenMethod.OnScreenActivate)
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             dcwObjTree.Focus()
@@ -270,20 +261,19 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub AddNewGraphTab(ByVal tag As String, ByVal s As String, ByVal sConnectionString As String, ByVal guidString As String, ByVal RefreshRate As Integer, FromSavedLayout As Boolean)
-        Dim tmpTab As TabbedDocument
         Try
             If tag Is Nothing OrElse tag.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If s Is Nothing OrElse s.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If sConnectionString Is Nothing OrElse sConnectionString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
@@ -300,11 +290,9 @@ Partial Public Class frmMain
 
             SandDockManager1.SerializeTabbedDocuments = True
 
-            tmpTab = TheTabPage
-            tmpTab.Open(WindowOpenMethod.OnScreenActivate)
-            tmpTab = Nothing
+            TheTabPage.Open(WindowOpenMethod.OnScreenActivate)
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             dcwObjTree.Focus()
@@ -313,20 +301,19 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub AddNewCPUTab(ByVal tag As String, ByVal s As String, ByVal sConnectionString As String, ByVal guidString As String, ByVal RefreshRate As Integer, FromSavedLayout As Boolean)
-        Dim tmpTab As TabbedDocument
         Try
             If tag Is Nothing OrElse tag.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("tag is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If s Is Nothing OrElse s.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("Server Name is empty. Possible SQL Server registration issue. Please drop and then re-add the SQL Server.: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
             If sConnectionString Is Nothing OrElse sConnectionString.Length = 0 Then
-                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
+                System.Windows.Forms.MessageBox.Show("sConnectionString is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                 Return
             End If
 
@@ -343,11 +330,9 @@ Partial Public Class frmMain
 
             SandDockManager1.SerializeTabbedDocuments = True
 
-            tmpTab = TheTabPage
-            tmpTab.Open(WindowOpenMethod.OnScreenActivate)
-            tmpTab = Nothing
+            TheTabPage.Open(WindowOpenMethod.OnScreenActivate)
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             dcwObjTree.Focus()
@@ -381,9 +366,8 @@ Partial Public Class frmMain
                 End If
 
                 Panel0.Text = "Processing Request..."
-                mTagString = String.Empty
                 ' The node's full tree path becomes the tag passed to every tab opened below.
-                mTagString = XTree.SelectedNode.FullPath.ToString.Trim
+                mTagString = XTree.SelectedNode.FullPath.Trim
 
                 If String.IsNullOrEmpty(mTagString) Then
                     mxErrorHandler.WriteToErrorLog("mTagString is nothing")
@@ -421,8 +405,8 @@ Partial Public Class frmMain
                     ' An empty name aborts only when SQLServer is not "--" and the tag is not
                     ' "ss". Otherwise the empty name passes through, and the AddNew method reports
                     ' the empty server name.
-                    If (String.Compare(CType(XTree.SelectedNode, zNode).SQLServer.ToString, "--", StringComparison.OrdinalIgnoreCase) <> 0) And _
-                            (String.Compare(CType(XTree.SelectedNode, zNode).Tag.ToString, "ss", StringComparison.OrdinalIgnoreCase) <> 0) Then
+                    If (String.Compare(nSelectedNode.SQLServer.ToString, "--", StringComparison.OrdinalIgnoreCase) <> 0) And _
+                            (String.Compare(nSelectedNode.Tag.ToString, "ss", StringComparison.OrdinalIgnoreCase) <> 0) Then
                         mxErrorHandler.WriteToErrorLog("SQL Server name is null in xtree.double.click")
                         MessageBox.Show("SQL Server name is null", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, Common.GetMessageBoxOptions())
                         Exit Sub
@@ -451,16 +435,16 @@ Partial Public Class frmMain
             End If
 
         Catch ex As IndexOutOfRangeException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Catch ex As ArgumentException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Catch ex As InvalidCastException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
         Finally
             ' Runs on every path, including early exits.
@@ -501,9 +485,9 @@ Partial Public Class frmMain
                 XTree.SelectedNode = nSelectedNode
 
                 ' Only "ss" nodes get the reports menu. Other node types show nothing.
-                If CType(XTree.SelectedNode, zNode).Tag.ToString.Equals("ss") Then
+                If nSelectedNode.Tag.ToString.Equals("ss") Then
 
-                    Dim MajorVersion As Integer = CType(XTree.SelectedNode, zNode).MajorVersion
+                    Dim MajorVersion As Integer = nSelectedNode.MajorVersion
 
                     ' Trace file reports are enabled only for MajorVersion 91 or 10. Every other
                     ' value, including 0, disables them.
@@ -545,8 +529,8 @@ Partial Public Class frmMain
     Private Shared Function GetAppConnName() As String
         Try
             Dim ic As String = "SQL SPY 6 Live Monitoring Edition"
-            If IO.File.Exists(Common.sAppPAth + "\AppConnName.txt") Then
-                ic = My.Computer.FileSystem.ReadAllText(Common.sAppPAth + "\AppConnName.txt")
+            If IO.File.Exists(Common.sAppPath + "\AppConnName.txt") Then
+                ic = My.Computer.FileSystem.ReadAllText(Common.sAppPath + "\AppConnName.txt")
             End If
 
             Return ic

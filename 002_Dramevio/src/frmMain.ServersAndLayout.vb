@@ -25,16 +25,16 @@ Partial Public Class frmMain
     Private Function AddNewServerToTree(ByVal servername As String, ByVal connStr As String, ByVal MajorVersion As Integer) As Boolean
         'parameters must not be blank/null
         If String.IsNullOrEmpty(servername) Then
-            MessageBox.Show("servername is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
+            MessageBox.Show("servername is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
             Return False
         End If
         If String.IsNullOrEmpty(connStr) Then
-            MessageBox.Show("connStr is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
+            MessageBox.Show("connStr is nothing: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
             Return False
         End If
         ' Versions below 7 are rejected before anything touches the tree.
         If MajorVersion < 7 Then
-            MessageBox.Show("MajorVersion is out of range: " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
+            MessageBox.Show("MajorVersion is out of range: " & System.Reflection.MethodBase.GetCurrentMethod().Name, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions())
             Return False
         End If
 
@@ -60,9 +60,7 @@ Partial Public Class frmMain
 
         With XTree
 
-            Dim CreateNewConnection As zNode = Nothing 'server node
-
-            CreateNewConnection = New zNode()
+            Dim serverNode As New zNode()
             ' A result of "200" or empty means the server could not be read. The node is then not
             ' added, and EndUpdate is called before returning. The refresh handler treats the same
             ' two values as offline.
@@ -74,27 +72,26 @@ Partial Public Class frmMain
             End Select
             ' For example, servername "SRV1" and sVersion "10" give the label "SRV1 (10)". The
             ' refresh handler rebuilds the label in this same format.
-            CreateNewConnection.Text = servername & " (" & sVersion & ")"
+            serverNode.Text = servername & " (" & sVersion & ")"
             ' "ss" marks server nodes. The refresh handler acts only on nodes with this tag;
             ' monitor leaves use "action" and the grouping node uses "unknown".
-            CreateNewConnection.Tag = "ss"
-            CreateNewConnection.MajorVersion = MajorVersion
-            CreateNewConnection.ConnectionString = connStr
-            CreateNewConnection.SQLServer = servername
+            serverNode.Tag = "ss"
+            serverNode.MajorVersion = MajorVersion
+            serverNode.ConnectionString = connStr
+            serverNode.SQLServer = servername
             'set the server icon
-            CreateNewConnection.ImageIndex = 1
-            CreateNewConnection.SelectedImageIndex = 1
+            serverNode.ImageIndex = 1
+            serverNode.SelectedImageIndex = 1
 
             ' Every child copies the server's connection string and MajorVersion, so each node
             ' holds what it needs without reading its parent.
-            Dim liveNode As zNode = Nothing 'live monitor node
-            liveNode = New zNode()
+            Dim liveNode As New zNode() 'live monitor node
             liveNode.SQLServer = "--"
             liveNode.Text = "Live Monitoring"
             liveNode.Tag = "unknown"
             liveNode.MajorVersion = MajorVersion
             liveNode.ConnectionString = connStr
-            CreateNewConnection.Nodes.Add(liveNode)
+            serverNode.Nodes.Add(liveNode)
 
 
             Dim mnode As New zNode 'live monitors
@@ -138,8 +135,8 @@ Partial Public Class frmMain
             End With
             liveNode.Nodes.Add(actNode)
 
-            Dim mNode3 As New zNode 'live monitors
-            With mNode3
+            Dim bubbleNode As New zNode 'connection bubble graph
+            With bubbleNode
                 .SQLServer = "--"
                 .Text = "Connection Bubble Graph"
                 .MajorVersion = MajorVersion
@@ -149,10 +146,10 @@ Partial Public Class frmMain
                 .SelectedImageIndex = 6
                 .Tag = "action"
             End With
-            liveNode.Nodes.Add(mNode3)
+            liveNode.Nodes.Add(bubbleNode)
 
-            Dim mNode4 As New zNode 'live monitors
-            With mNode4
+            Dim cpuNode As New zNode 'CPU monitor
+            With cpuNode
                 .SQLServer = "--"
                 .Text = "CPU Monitor"
                 .MajorVersion = MajorVersion
@@ -162,13 +159,13 @@ Partial Public Class frmMain
                 .SelectedImageIndex = 6
                 .Tag = "action"
             End With
-            liveNode.Nodes.Add(mNode4)
+            liveNode.Nodes.Add(cpuNode)
 
             liveNode.ImageIndex = 10
             liveNode.SelectedImageIndex = 10
 
             'New SQL Server connection is added to the Root
-            XTree.Nodes(0).Nodes.Add(CreateNewConnection)
+            XTree.Nodes(0).Nodes.Add(serverNode)
             .Nodes(0).Expand()
             .EndUpdate()
 
@@ -208,12 +205,12 @@ Partial Public Class frmMain
                 End If
             End If
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
     End Sub
 
     Private Sub RemoveThisSQLServerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveThisSQLServerToolStripMenuItem.Click
-        btnRemove_Click()
+        RemoveSelectedServer()
     End Sub
 #End Region
 
@@ -240,11 +237,11 @@ Partial Public Class frmMain
             .Manager = SandDockManager1
             ' Closing the tab disposes it. PersistState keeps it in the saved layout.
             .CloseAction = DockControlCloseAction.Dispose
-            .BorderStyle = CType(3, TD.SandDock.Rendering.BorderStyle)
+            .BorderStyle = Rendering.BorderStyle.Raised3D
             .PersistState = True
             'add the tab
             .BackColor = Color.White
-            .Open(CType(3, TD.SandDock.WindowOpenMethod))
+            .Open(WindowOpenMethod.OnScreenActivate)
             ' This lets the new tab paint before the handler returns.
             Application.DoEvents()
         End With
@@ -274,9 +271,9 @@ Partial Public Class frmMain
 
     Private Sub mnuCopyConnectionStr_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCopyConnectionStr.Click
         If XTree.SelectedNode Is Nothing Then Exit Sub
-        Dim zz As zNode = CType(XTree.SelectedNode, zNode)
+        Dim serverNode As zNode = CType(XTree.SelectedNode, zNode)
         ' Clipboard.SetText throws on a null or empty string.
-        Clipboard.SetText(zz.ConnectionString)
+        Clipboard.SetText(serverNode.ConnectionString)
         MessageBox.Show("Connection String has been copied to Clipboard")
     End Sub
 
@@ -527,7 +524,7 @@ Partial Public Class frmMain
         Dim refRate As Integer = 5
 
         Dim dt As New DataTable("xxx")
-        Dim dc As New DataColumn
+        Dim dc As DataColumn
         Dim row As DataRow = Nothing
 
         dc = New DataColumn()
@@ -562,8 +559,7 @@ Partial Public Class frmMain
 
         Dim mytab As TheTabDoc
         ' Every open document must be a TheTabDoc, with a non-Nothing Tag, or the loop throws.
-        For Each x As TheTabDoc In SandDockManager1.Documents
-            mytab = x
+        For Each mytab In SandDockManager1.Documents
             tabGuid = mytab.Guid.ToString
             tabText = mytab.TabText
             connectStr = mytab.TheConnectionStr

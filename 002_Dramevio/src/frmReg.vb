@@ -3,7 +3,7 @@ Public Class frmReg
     ''' Stays False unless Save is clicked, so closing by Escape or the title bar reads as
     ''' cancelled.
     ''' </summary>
-    Dim b As Boolean
+    Dim blnSave As Boolean
     Readonly Property Server() As String
         Get
             Return txtServer.Text
@@ -26,13 +26,13 @@ Public Class frmReg
     End Property
     Readonly Property Save() As Boolean
         Get
-            Return b
+            Return blnSave
         End Get
     End Property
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         ' Set before Close so Save already holds True when the caller reads it after the dialog
         ' returns.
-        b = True
+        blnSave = True
         Me.Close()
     End Sub
 
@@ -54,7 +54,7 @@ Public Class frmReg
     End Sub
 
     Private Sub KryptonButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles KryptonButton1.Click
-        b = False
+        blnSave = False
         Me.Close()
     End Sub
 End Class
