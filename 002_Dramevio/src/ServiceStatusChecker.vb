@@ -55,14 +55,14 @@ Public Class ServiceStatusChecker
 						
 						If Not arrServices Is Nothing Then Array.Clear(arrServices, 0, 0)
 
-						For Each _list As System.Collections.DictionaryEntry In htServersToMonitor
-								sMachineOrServername = CStr(_list.Key)
+						For Each entry As System.Collections.DictionaryEntry In htServersToMonitor
+								sMachineOrServername = CStr(entry.Key)
 								arrServices = ServiceController.GetServices(sMachineOrServername)
 								
 								If blnError Then Exit For
 
 								For i As Integer = 0 To arrServices.Length - 1
-										If arrServices(i).DisplayName.ToString().Contains("SQL") OrElse arrServices(i).DisplayName.ToString().Contains("sql") Then 
+										If arrServices(i).DisplayName.Contains("SQL") OrElse arrServices(i).DisplayName.Contains("sql") Then 
 												row = _table.NewRow
 										    
 												row("Server") = sMachineOrServername
@@ -130,8 +130,7 @@ Public Class ServiceStatusChecker
 		Private Function GetServiceStatus(ByVal strServiceName As String, ByVal box As String) As ServiceControllerStatus
 				Try
 						Using controller As New ServiceController(strServiceName, box)
-								Dim status As ServiceControllerStatus = controller.Status
-								Return status
+								Return controller.Status
 						End Using
 				Catch ex As System.ComponentModel.Win32Exception
 						blnError = True

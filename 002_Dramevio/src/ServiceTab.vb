@@ -80,12 +80,12 @@ Public Class ServiceTab
         End If
     End Sub
 
-    Private Sub tbPause_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbPause.Click
+    Private Sub tbPause_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbPause.Click
         If Timer1.Enabled Then
             Timer1.Enabled = False
             ' blnPaused mirrors the disabled timer so the rate handler leaves it stopped.
             blnPaused = Not (Timer1.Enabled)
-            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicerunning.ico")
+            Me.tbPause.Image = Image.FromFile(Common.sAppPath & "/images/servicerunning.ico")
             Me.tbPause.ToolTipText = "Start"
 
             Me.TabText = Me.TabText
@@ -98,7 +98,7 @@ Public Class ServiceTab
                 Timer1.Enabled = True
                 blnPaused = Not (Timer1.Enabled)
                 Timer1.Start()
-                Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicepaused.ico")
+                Me.tbPause.Image = Image.FromFile(Common.sAppPath & "/images/servicepaused.ico")
                 Me.tbPause.ToolTipText = "Pause"
                 Me.Text = Me.TabText
                 Me.tbMessage.Text = "Please Wait..."
@@ -111,7 +111,7 @@ Public Class ServiceTab
         Exit Sub
     End Sub
 
-    Private Sub ToolStripTrackBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
+    Private Sub ToolStripNum1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
         Timer1.Enabled = False
         ' The interval is in milliseconds, so a value of 90 gives 90000. The timer is restarted
         ' only when not paused, so changing the rate never resumes a paused monitor.
@@ -122,9 +122,9 @@ Public Class ServiceTab
 
     Private Sub tbColorize_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbColorize.CheckedChanged
 
-        ' Unchecked is 0, so both Checked and Indeterminate turn colouring on. Reloading the data
-        ' source makes the grid format its cells again with the new setting.
-        blnColorize = Not (CUInt(tbColorize.CheckState) = 0)
+        ' Both Checked and Indeterminate turn colouring on. Reloading the data source makes the
+        ' grid format its cells again with the new setting.
+        blnColorize = tbColorize.CheckState <> CheckState.Unchecked
         ServiceGrid.DataSource = MyServiceChecker.LoadServices
         If MyServiceChecker.HasError And Not String.IsNullOrEmpty(MyServiceChecker.ErrorString) Then
             Timer1.Enabled = False
@@ -160,7 +160,7 @@ Public Class ServiceTab
         If blnColorize = False Then
             Exit Sub
         End If
-        Dim existingViewTextColor As String = ""
+        Dim statusText As String = ""
 
         If ServiceGrid.Columns(e.ColumnIndex).Name.Equals("Status") Then
             If ServiceGrid.DataSource IsNot Nothing Then
@@ -170,29 +170,29 @@ Public Class ServiceTab
                         ' formatted. The Status column must stay third in the data source. User
                         ' column reordering only changes the display order, so it does not affect
                         ' this index.
-                        existingViewTextColor = TryCast(ServiceGrid.Rows(e.RowIndex).Cells(2).Value, String)
+                        statusText = TryCast(ServiceGrid.Rows(e.RowIndex).Cells(2).Value, String)
                         ' Matching ignores case. Values other than the names below keep the
                         ' default cell style.
-                        If [String].Compare(existingViewTextColor, "stopped", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "stopped", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.Red
                             e.CellStyle.ForeColor = Color.White
                         End If
-                        If [String].Compare(existingViewTextColor, "StopPending", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "StopPending", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.Orange
                         End If
-                        If [String].Compare(existingViewTextColor, "Paused", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "Paused", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.Yellow
                         End If
-                        If [String].Compare(existingViewTextColor, "PausePending", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "PausePending", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.Goldenrod
                         End If
-                        If [String].Compare(existingViewTextColor, "StartPending", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "StartPending", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.LightGreen
                         End If
-                        If [String].Compare(existingViewTextColor, "ContinuePending", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "ContinuePending", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.LightPink
                         End If
-                        If [String].Compare(existingViewTextColor, "Running", StringComparison.OrdinalIgnoreCase) = 0 Then
+                        If [String].Compare(statusText, "Running", StringComparison.OrdinalIgnoreCase) = 0 Then
                             e.CellStyle.BackColor = Color.DarkSeaGreen
                         End If
                         Return
@@ -223,18 +223,18 @@ Public Class ServiceTab
             ' This leaves the same state as the pause button, so the next click on it resumes.
             blnPaused = Not (Timer1.Enabled)
 
-            Me.tbPause.Image = Image.FromFile(Common.sAppPAth & "/images/servicerunning.ico")
+            Me.tbPause.Image = Image.FromFile(Common.sAppPath & "/images/servicerunning.ico")
             Me.tbPause.ToolTipText = "Start"
             tbPause.Invalidate()
             Me.TabText = Me.TabText
             Me.tbMessage.Text = "Paused"
 
         Catch Exc As FieldAccessException
-            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch Exc As System.IO.FileNotFoundException
-            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch Exc As NullReferenceException
-            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(Exc, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
 
     End Sub
