@@ -22,7 +22,7 @@ Public Class MonitorTabsTests
     End Sub
 
     Private Shared Function Temp(name As String) As String
-        Return Path.Combine(Common.sAppPAth, "tempbin", name)
+        Return Path.Combine(Common.sAppPath, "tempbin", name)
     End Function
 
     ''' <summary>Another session on the stand-in, under its own program name, that has run one query.</summary>
@@ -81,7 +81,7 @@ Public Class MonitorTabsTests
 
         ' Double-click TabsA: its Resource Usage Cost report with the SQL it ran.
         grid.CurrentCell = row("TabsA").Cells(0)
-        Support.Invoke(tab, "ucGrid_DoubleClick", grid, EventArgs.Empty)
+        Support.Invoke(tab, "kDataGridView_DoubleClick", grid, EventArgs.Empty)
         Dim ruc = File.ReadAllText(Temp("ruc.html"))
         Assert.Contains("SPID:" & CStr(row("TabsA").Cells("SPID").Value) & "<br>Login:sa<br>Program:TabsA<br>", ruc)
         Assert.Contains("SQL Code:</font></b><br>SELECT name FROM sys.databases<br>", ruc)
@@ -91,7 +91,7 @@ Public Class MonitorTabsTests
         Assert.Contains("<td>TabsA</td>", File.ReadAllText(Temp("User Connections.htm")))
 
         ' Sort by SPID (the first click sorts descending); the order holds through the next scans.
-        Support.Invoke(tab, "ucGrid_ColumnHeaderMouseClick", grid, New DataGridViewCellMouseEventArgs(grid.Columns("SPID").Index, -1, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
+        Support.Invoke(tab, "kDataGridView_ColumnHeaderMouseClick", grid, New DataGridViewCellMouseEventArgs(grid.Columns("SPID").Index, -1, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)))
 
         ' Kill TabsB as the grid's menu does; it is gone at the next scan.
         grid.ClearSelection() : row("TabsB").Selected = True
@@ -155,7 +155,7 @@ Public Class MonitorTabsTests
         Assert.Equal(1, CInt(Member(counts, "WaitOverZero")))
         Assert.Equal(0, CInt(Member(counts, "Blocked")))
         Assert.Equal(CInt(Member(tab, "TotalBubbles")), CType(Member(tab, "table"), DataTable).Rows.Count)
-        Support.Invoke(tab, "tbPause_Click1", tab.tbPause, EventArgs.Empty)
+        Support.Invoke(tab, "tbPause_Click", tab.tbPause, EventArgs.Empty)
         Assert.False(tab.Timer1.Enabled)
         Support.Invoke(tab, "tbRefresh_Click", tab.tbRefresh, EventArgs.Empty)
         Dim worker = CType(Member(tab, "mBkWorkerEx"), ComponentModel.BackgroundWorker)
@@ -184,7 +184,7 @@ Public Class MonitorTabsTests
     Public Sub PauseClickedDuringAScanStaysPausedAndAPausedDoubleClickWarns()
         Connect("TabsA")
         For Each t In {("Activity Monitors", "tmrGraph", "tbPause_Click"), ("CPU Monitor", "Timer1", "tbPause_Click"),
-                       ("Connection Bubble Graph", "Timer1", "tbPause_Click1"), ("User Connections", "tmrScan", "tbPause_Click")}
+                       ("Connection Bubble Graph", "Timer1", "tbPause_Click"), ("User Connections", "tmrScan", "tbPause_Click")}
             Dim tab = Open(t.Item1)
             Support.Pump(200)
             Dim timer = CType(Member(tab, t.Item2), Timer), worker = CType(Member(tab, "mBkWorkerEx"), ComponentModel.BackgroundWorker)
@@ -199,7 +199,7 @@ Public Class MonitorTabsTests
         Assert.True(WaitFor(Function() grid.RowCount > 0))
         grid.CurrentCell = grid.Rows(0).Cells(0)
         Support.Answer(Of Form)(DialogResult.OK)
-        Support.Invoke(uc, "ucGrid_DoubleClick", grid, EventArgs.Empty)
+        Support.Invoke(uc, "kDataGridView_DoubleClick", grid, EventArgs.Empty)
         Assert.StartsWith("User Connection Monitor is paused!", Support.Messages.First())
     End Sub
 

@@ -137,7 +137,7 @@ Public Class ActivityGraphTab
         GraphWorkload.Dock = DockStyle.Fill
 
         'Add and hook the button spec 
-        khgGraph.ButtonSpecs.Add(bsGRaph)
+        khgGraph.ButtonSpecs.Add(bsGraph)
         khgGraph.HeaderStylePrimary = HeaderStyle.Secondary
 
         'Add the toolstrip docked at the top
@@ -200,7 +200,7 @@ Public Class ActivityGraphTab
     Friend WithEvents khgGraph As New ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup
     Friend WithEvents khgResourceBars As New ComponentFactory.Krypton.Toolkit.KryptonHeaderGroup
     Friend WithEvents bsRbar As New ComponentFactory.Krypton.Toolkit.ButtonSpecHeaderGroup
-    Friend WithEvents bsGRaph As New ComponentFactory.Krypton.Toolkit.ButtonSpecHeaderGroup
+    Friend WithEvents bsGraph As New ComponentFactory.Krypton.Toolkit.ButtonSpecHeaderGroup
 
     'This method is supposed to run very fast, as it is on the main UI thread
     Private Sub ActivityGraphTab_Closing(ByVal sender As Object, ByVal e As TD.SandDock.DockControlClosingEventArgs) Handles Me.Closing
@@ -214,7 +214,7 @@ Public Class ActivityGraphTab
 
     End Sub
 
-    Private Sub GraphTab_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Private Sub ActivityGraphTab_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
 
         lblStatusBar.Text = "Starting ..."
         lblResourceBarTitle.Text = "Resource Distribution"
@@ -249,10 +249,9 @@ Public Class ActivityGraphTab
             ' that completes restarts a paused graph.
             blnPaused = Not tmrGraph.Enabled
 
-            ' The icon is loaded from the images folder under sAppPAth on each click. FromFile
+            ' The icon is loaded from the images folder under sAppPath on each click. FromFile
             ' throws if the file is missing.
-            Dim runPic As Image = System.Drawing.Image.FromFile(sAppPAth & "/images/servicerunning.ico")
-            tbPause.Image = runPic
+            tbPause.Image = System.Drawing.Image.FromFile(sAppPath & "/images/servicerunning.ico")
             tbPause.ToolTipText = "Start"
             tbMessage.Text = "Paused"
 
@@ -269,8 +268,7 @@ Public Class ActivityGraphTab
             blnPaused = Not tmrGraph.Enabled
             tmrGraph.Start()
 
-            Dim pausePic As Image = System.Drawing.Image.FromFile(sAppPAth & "/images/servicepaused.ico")
-            tbPause.Image = pausePic
+            tbPause.Image = System.Drawing.Image.FromFile(sAppPath & "/images/servicepaused.ico")
             tbPause.ToolTipText = "Pause"
             tbMessage.Text = "Please Wait..."
 
@@ -325,11 +323,7 @@ Public Class ActivityGraphTab
     End Sub
 
     Private Sub mnHideTimeLine_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnHideTimeLine.Click
-        If mnHideTimeLine.Checked = True Then
-            GraphWorkload.HideTimeLine = True
-        Else
-            GraphWorkload.HideTimeLine = False
-        End If
+        GraphWorkload.HideTimeLine = mnHideTimeLine.Checked
     End Sub
 
     Private Sub tbClear_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tbClear.Click
@@ -362,8 +356,7 @@ Public Class ActivityGraphTab
     End Sub
 
     Private Shared Function Datex(ByVal start As Date, ByVal mEnd As Date) As String
-        Dim ts As New TimeSpan
-        ts = start.Subtract(mEnd)
+        Dim ts As TimeSpan = start.Subtract(mEnd)
         Dim timer As Double
         timer = ts.TotalSeconds
 
@@ -412,12 +405,12 @@ Public Class ActivityGraphTab
                 End If
             Else
                 If mBkWorkerEx IsNot Nothing Then
-                    Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(topx.Message().ToString, 1, 50) & "...")
+                    Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(topx.Message, 1, 50) & "...")
                 End If
             End If
             Return 0
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return 0
         End Try
     End Function
@@ -500,7 +493,7 @@ Public Class ActivityGraphTab
             If topx.Message Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(topx.Message().ToString, 1, 50) & "...")
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(topx.Message, 1, 50) & "...")
             End If
             ResourceBars1.spbCPU.Value = 0
             ResourceBars1.spbIO.Value = 0
@@ -510,10 +503,10 @@ Public Class ActivityGraphTab
         Catch ex As NullReferenceException
 
         Catch ex As System.OverflowException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Catch ex As System.DivideByZeroException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Catch sqlEx As SqlException
             Select Case sqlEx.Number
@@ -546,8 +539,7 @@ Public Class ActivityGraphTab
             If e.Cancelled Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Operation Stopped")
             ElseIf e.Error IsNot Nothing Then
-                Dim Str As String = String.Format("An error occurred: {0}", e.Error.ToString())
-                mxErrorHandler.ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                mxErrorHandler.ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod.Name)
             ElseIf e.Result IsNot Nothing Then
                 ' Only the success flag is used; the parsed number is thrown away and the value is
                 ' read again with CType below.
@@ -562,7 +554,7 @@ Public Class ActivityGraphTab
                     GraphWorkload.RefreshGraph()
                     GraphWorkload.Invalidate()
                 Else
-                    mxErrorHandler.WriteToErrorLog(e.Error.ToString() & vbCrLf & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString() & vbCrLf & "Activity Monitors")
+                    mxErrorHandler.WriteToErrorLog(e.Error.ToString() & vbCrLf & System.Reflection.MethodBase.GetCurrentMethod.Name & vbCrLf & "Activity Monitors")
                     GraphPoint = 0
                     GraphWorkload.Value = GraphPoint
                     GraphWorkload.RefreshGraph()
@@ -571,15 +563,15 @@ Public Class ActivityGraphTab
 
             End If
         Catch icast As InvalidCastException
-            mxErrorHandler.ErrHandler(icast, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(icast, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch te As System.Reflection.TargetInvocationException
-            mxErrorHandler.ErrHandler(te, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(te, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch tAbort As System.Threading.ThreadAbortException
             ' ResetAbort stops the abort from being rethrown, so the Finally still restarts the
             ' timer.
             System.Threading.Thread.ResetAbort()
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Finally
             'DOUBLE LAYER CONTROL
             'continue here if error
@@ -604,7 +596,7 @@ Public Class ActivityGraphTab
         tbMessage.Text = Text
     End Sub
 
-    Private Sub picGraph_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub GraphWorkload_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If e.Button = Windows.Forms.MouseButtons.Right Then
             mContextMnu.Show(GraphWorkload, New Point(e.X, e.Y))
         End If
@@ -620,7 +612,7 @@ Public Class ActivityGraphTab
     End Sub
 
     'sets interval
-    Private Sub ToolStripTrackBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
+    Private Sub ToolStripNum1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
         ' The timer is stopped while the interval changes and only re-enabled when not paused. For
         ' example, a value of 10 gives 10000 ms.
         tmrGraph.Enabled = False
@@ -647,13 +639,13 @@ Public Class ActivityGraphTab
             If pStr Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), pStr.ToString)
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), pStr)
             End If
         ElseIf len > 50 Then
             If pStr Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(pStr.ToString, 1, 50) & "...")
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(pStr, 1, 50) & "...")
             End If
         End If
         Return pStr

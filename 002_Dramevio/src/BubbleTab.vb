@@ -143,7 +143,7 @@ Partial Public Class BubbleTab
 #Region " Error "
 
             If Not e.Error Is Nothing Then
-                ErrHandler(e.Error, MethodBase.GetCurrentMethod.Name.ToString)
+                ErrHandler(e.Error, MethodBase.GetCurrentMethod.Name)
                 Exit Try
             End If
 
@@ -164,7 +164,6 @@ Partial Public Class BubbleTab
                 ' A cell that does not parse as an integer counts as zero. An empty result table
                 ' throws here and is handled by the general Catch.
                 Dim result As Boolean = Integer.TryParse(DirectCast(e.Result, System.Data.DataTable).Rows(0)(0).ToString, values)
-                values = 0
                 If result = True Then
                     SleepingBubbles = DirectCast(e.Result, System.Data.DataTable).Rows(0)(0)
                 Else
@@ -172,7 +171,6 @@ Partial Public Class BubbleTab
                 End If
                 ' ------------------------------------------------
                 result = Integer.TryParse(DirectCast(e.Result, System.Data.DataTable).Rows(0)(1).ToString, values)
-                values = 0
                 If result = True Then
                     ActionBubbles = DirectCast(e.Result, System.Data.DataTable).Rows(0)(1)
                 Else
@@ -180,7 +178,6 @@ Partial Public Class BubbleTab
                 End If
                 ' ------------------------------------------------
                 result = Integer.TryParse(DirectCast(e.Result, System.Data.DataTable).Rows(0)(2).ToString, values)
-                values = 0
                 If result = True Then
                     BlockedBubbles = DirectCast(e.Result, System.Data.DataTable).Rows(0)(2)
                 Else
@@ -188,7 +185,6 @@ Partial Public Class BubbleTab
                 End If
                 ' ------------------------------------------------
                 result = Integer.TryParse(DirectCast(e.Result, System.Data.DataTable).Rows(0)(3).ToString, values)
-                values = 0
                 If result = True Then
                     WaitTimeBubbles = DirectCast(e.Result, System.Data.DataTable).Rows(0)(3)
                 Else
@@ -266,7 +262,7 @@ Partial Public Class BubbleTab
                 ActionBubbles = 0
                 BlockedBubbles = 0
                 WaitTimeBubbles = 0
-                WriteToErrorLog("Results returned nothing for the Bubble Graph" & vbNewLine & MethodBase.GetCurrentMethod.Name.ToString & vbNewLine & "Bubble Graph")
+                WriteToErrorLog("Results returned nothing for the Bubble Graph" & vbNewLine & MethodBase.GetCurrentMethod.Name & vbNewLine & "Bubble Graph")
             End If
             ' These are recorded after every completed run, including the zero path.
             iOldSleepingValue = SleepingBubbles
@@ -274,15 +270,15 @@ Partial Public Class BubbleTab
             iOldBlockedValue = BlockedBubbles
             iOldWaitTimeValue = WaitTimeBubbles
         Catch ex As InvalidCastException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
         Catch ex As Reflection.TargetInvocationException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
         Catch ex As System.Threading.ThreadAbortException
             ' ResetAbort lets the handler return normally instead of the abort being raised again
             ' at the end of the Catch.
             System.Threading.Thread.ResetAbort()
         Catch ex As Exception
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
         Finally
             ' TotalBubbles is recomputed only when a result arrives, so after an error, a cancel
             ' or an empty result the title keeps the previous count.
@@ -350,7 +346,7 @@ Partial Public Class BubbleTab
             End If
             Return GetTableFromDataSetByNumber(ds, 0)
         Catch ex As VersionNotFoundException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Catch ioe As InvalidOperationException
             ' A timeout is recognised by its message text. Any other message is cut to its first
@@ -358,20 +354,20 @@ Partial Public Class BubbleTab
             If ioe.Message Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ioe.Message.ToString, 1, 50) & "...")
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ioe.Message, 1, 50) & "...")
             End If
             Return Nothing
         Catch ex As IndexOutOfRangeException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Catch ex As ArithmeticException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Catch ex As NullReferenceException
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Catch ex As Exception
-            ErrHandler(ex, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ex, MethodBase.GetCurrentMethod.Name)
             Return Nothing
         End Try
     End Function
@@ -410,7 +406,7 @@ Partial Public Class BubbleTab
             mLeft = CInt((x2 * Rnd()) + 1)
             mTop = CInt((y2 * Rnd()) + 1)
         Catch ae As ArithmeticException
-            ErrHandler(ae, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ae, MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -434,7 +430,7 @@ Partial Public Class BubbleTab
                 dgs.GridColumnStyles.Add(cts)
             Next
         Catch ne As NullReferenceException
-            ErrHandler(ne, MethodBase.GetCurrentMethod.Name.ToString)
+            ErrHandler(ne, MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -492,13 +488,13 @@ Partial Public Class BubbleTab
         CopyImage(BubbleGraph)
     End Sub
 
-    Private Sub tbPause_Click1(ByVal sender As Object, ByVal e As EventArgs) Handles tbPause.Click
+    Private Sub tbPause_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tbPause.Click
         If Not blnPaused Then
             Timer1.Enabled = False
             ' blnPaused keeps the pause state after each toggle so that neither a rate change nor
             ' a completed scan resumes polling.
             blnPaused = Not Timer1.Enabled
-            tbPause.Image = Image.FromFile(sAppPAth & "/images/servicerunning.ico")
+            tbPause.Image = Image.FromFile(sAppPath & "/images/servicerunning.ico")
             tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim
             Me.Text = Me.TabText
@@ -509,7 +505,7 @@ Partial Public Class BubbleTab
             Timer1.Enabled = True
             blnPaused = Not Timer1.Enabled
             Timer1.Start()
-            tbPause.Image = Image.FromFile(sAppPAth & "/images/servicepaused.ico")
+            tbPause.Image = Image.FromFile(sAppPath & "/images/servicepaused.ico")
             tbPause.ToolTipText = "Pause"
             Me.Text = Me.TabText
             mStartTime = Now
@@ -521,7 +517,7 @@ Partial Public Class BubbleTab
         RefreshRate = ToolStripNum1.Value
     End Sub
 
-    Private Sub ToolStripTrackBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripNum1.ValueChanged
+    Private Sub ToolStripNum1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripNum1.ValueChanged
         Timer1.Enabled = False
         ' The rate is in seconds and the interval is in milliseconds, so the default of 5 gives
         ' 5000, and the range 3 to 120 gives 3000 to 120000. Disabling and re-enabling restarts
@@ -551,13 +547,13 @@ Partial Public Class BubbleTab
             If ErrorMsg Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), ErrorMsg.ToString)
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), ErrorMsg)
             End If
         ElseIf nLength > 50 Then
             If ErrorMsg Like "*Timeout* expired*" Then
                 Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Connection Timeout. Waiting on Response...")
             Else
-                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ErrorMsg.ToString, 1, 50) & "...")
+                Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ErrorMsg, 1, 50) & "...")
             End If
         End If
         Return ErrorMsg
@@ -569,9 +565,9 @@ Partial Public Class BubbleTab
 
     Private Sub tbInfo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tbInfo.Click
         ' The help page is modal, and the form is disposed once it closes.
-        Dim frmXLocks As New frmInfo(My.Application.Info.DirectoryPath & "\includes\BubbleGraphInfo.html")
-        frmXLocks.ShowDialog()
-        frmXLocks.Dispose()
+        Dim info As New frmInfo(My.Application.Info.DirectoryPath & "\includes\BubbleGraphInfo.html")
+        info.ShowDialog()
+        info.Dispose()
     End Sub
 
 #End Region

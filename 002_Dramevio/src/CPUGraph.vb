@@ -36,7 +36,6 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
           ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles mBkWorkerEx.RunWorkerCompleted
 
         Try
-            Dim strValue As String
             Dim TestValue As Boolean = False
             Dim intValue As Integer = 0
 
@@ -47,13 +46,11 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
                 Me.Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), "Operation Stopped")
 
             ElseIf Not (e.Error Is Nothing) Then
-                strValue = String.Format("An error occurred: {0}", e.Error.ToString)
-                mxErrorHandler.ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+                mxErrorHandler.ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod().Name)
 
             ElseIf Not (e.Result Is Nothing) Then
                 TestValue = Int32.TryParse(e.Result.ToString, intValue)
 
-                intValue = Nothing
                 If TestValue = True Then
                     ' GetFinalValue returns an Integer, so the heading shows a whole percent, for
                     ' example "CPU Usage: 37%".
@@ -64,7 +61,7 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
                     Me.GraphWorkload.Invalidate()
                 Else
                     mxErrorHandler.WriteToErrorLog(e.Error.ToString + vbNewLine _
-                                                   + System.Reflection.MethodBase.GetCurrentMethod().Name.ToString + vbNewLine _
+                                                   + System.Reflection.MethodBase.GetCurrentMethod().Name + vbNewLine _
                                                     + "CPU Monitor")
                     ' The graph plots 0 while the heading shows -1%, so an unparsable result shows
                     ' up only in the heading.
@@ -77,17 +74,17 @@ ByVal e As System.ComponentModel.DoWorkEventArgs) Handles mBkWorkerEx.DoWork
             End If
 
         Catch exIC As InvalidCastException
-            mxErrorHandler.ErrHandler(exIC, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(exIC, System.Reflection.MethodBase.GetCurrentMethod().Name)
             Return
         Catch tie As System.Reflection.TargetInvocationException
-            mxErrorHandler.ErrHandler(tie, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(tie, System.Reflection.MethodBase.GetCurrentMethod().Name)
             Return
         Catch ex As System.Threading.ThreadAbortException
             ' ResetAbort cancels the pending abort so the handler completes and the Finally
             ' restarts the timer unless paused.
             System.Threading.Thread.ResetAbort()
         Catch exth As Exception
-            mxErrorHandler.ErrHandler(exth, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(exth, System.Reflection.MethodBase.GetCurrentMethod().Name)
             Return
         Finally
             ForceGarbageCollection()
@@ -111,7 +108,6 @@ ByVal Text As String)
             ' Checking for cancellation first avoids a server round trip for a poll that would be
             ' discarded.
             If mBkWorkerEx.CancellationPending Then
-                GetFinalValue = Nothing
                 Return 0
             End If
 
@@ -123,7 +119,7 @@ ByVal Text As String)
             End If
             Return GlobalGetFinalValue(sConnectionString, Me.Guid.ToString(), sCPUScript.ToString(), Me.TabText)
         Catch ex As System.Threading.ThreadAbortException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         Catch exSql As SqlException
             GlobalSqlException = exSql
             ' Any SQL error other than number 0 is shown in the status label.
@@ -147,13 +143,13 @@ ByVal Text As String)
                 If Not (mBkWorkerEx Is Nothing) Then
                     ' Mid is 1-based and takes at most 50 characters, so an 80-character message
                     ' shows its first 50 followed by "...".
-                    Me.Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ioe.Message.ToString, 1, 50) + "...")
+                    Me.Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), Mid(ioe.Message, 1, 50) + "...")
 
                 End If
             End If
             Return 0
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
             Return 0
         End Try
     End Function
@@ -248,11 +244,11 @@ ByVal Text As String)
         tabTextTitle = Me.TabText
     End Sub
 
-    Private Sub ToolStripTrackBar1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.TextChanged
+    Private Sub ToolStripNum1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.TextChanged
         Me.RefreshRate = ToolStripNum1.Value
     End Sub
 
-    Private Sub ToolStripTrackBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
+    Private Sub ToolStripNum1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
         ' The timer is disabled before the interval changes and re-enabled only when not paused,
         ' so changing the rate while paused does not resume polling.
         Me.Timer1.Enabled = False
@@ -267,11 +263,9 @@ ByVal Text As String)
         If Me.blnPaused = False Then
             Me.Timer1.Enabled = False
             Me.blnPaused = Not Me.Timer1.Enabled
-            Dim img1 As Image
             ' Image.FromFile throws if the icon file is missing from the images folder under the
             ' application path.
-            img1 = Bitmap.FromFile(sAppPAth & "/images/servicerunning.ico")
-            Me.tbPause.Image = img1
+            Me.tbPause.Image = Bitmap.FromFile(sAppPath & "/images/servicerunning.ico")
             Me.tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim
             Me.Text = Me.TabText
@@ -293,9 +287,7 @@ ByVal Text As String)
                 Me.Timer1.Enabled = True
                 Me.blnPaused = Not Me.Timer1.Enabled
                 Me.Timer1.Start()
-                Dim img1 As Image
-                img1 = Bitmap.FromFile(sAppPAth & "/images/servicepaused.ico")
-                Me.tbPause.Image = img1
+                Me.tbPause.Image = Bitmap.FromFile(sAppPath & "/images/servicepaused.ico")
                 Me.tbPause.ToolTipText = "Pause"
                 Me.Text = Me.TabText
                 ' The elapsed time in the header description counts from this resume.
@@ -410,11 +402,7 @@ ByVal Text As String)
     End Sub
 
     Private Sub mnHideTimeLine_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnHideTimeLine.Click
-        If Me.mnHideTimeLine.Checked = True Then
-            Me.GraphWorkload.HideTimeLine = True
-        Else
-            Me.GraphWorkload.HideTimeLine = False
-        End If
+        Me.GraphWorkload.HideTimeLine = Me.mnHideTimeLine.Checked
 
     End Sub
     ''' <summary>
@@ -444,7 +432,7 @@ ByVal Text As String)
                                                   "Connection Timeout. Waiting on Response...")
                     Else
                         Me.Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), _
-                                      SQLMessage.ToString)
+                                      SQLMessage)
                     End If
 
                 ' A message over 50 characters is cut to its first 50 plus "...", unless it is a
@@ -456,7 +444,7 @@ ByVal Text As String)
 
                     Else
                         Me.Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), _
-                                      Mid(SQLMessage.ToString, 1, 50) + "...")
+                                      Mid(SQLMessage, 1, 50) + "...")
 
                     End If
             End Select

@@ -42,7 +42,7 @@ Public Class DatabaseActivityGraphTab
         mBkWorkerEx.WorkerSupportsCancellation = True
 
         tbPause.DisplayStyle = ToolStripItemDisplayStyle.Image
-        tbPause.Image = Image.FromFile(sAppPAth & "/images/servicepaused.ico")
+        tbPause.Image = Image.FromFile(sAppPath & "/images/servicepaused.ico")
         tbPause.ToolTipText = "Pause"
         tbInfo.DisplayStyle = ToolStripItemDisplayStyle.Image
         tbInfo.Image = My.Resources.Resources.shell32_dll_Ico1106_ico_Ico1
@@ -169,7 +169,7 @@ Public Class DatabaseActivityGraphTab
     Private Sub tbPause_Click(ByVal sender As Object, ByVal e As EventArgs) Handles tbPause.Click
         blnPaused = Not blnPaused
         Timer1.Enabled = Not blnPaused
-        tbPause.Image = Image.FromFile(sAppPAth & If(blnPaused, "/images/servicerunning.ico", "/images/servicepaused.ico"))
+        tbPause.Image = Image.FromFile(sAppPath & If(blnPaused, "/images/servicerunning.ico", "/images/servicepaused.ico"))
         tbPause.ToolTipText = If(blnPaused, "Start", "Pause")
         tbMessage.Text = If(blnPaused, "Paused", "Please Wait...")
         ' The elapsed time in the header counts from the last resume.

@@ -5,10 +5,7 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports System.Text.RegularExpressions
-Imports Dramevio.RuleManager
-Imports Dramevio.ThreadSaveDataTable
 Imports Dramevio.ISpySQL
-Imports Dramevio.clsTheConnectionMngr
 Imports System.Threading
 ''' <summary>
 ''' Dockable tab that lists the active connections to one server. tmrScan drives each refresh
@@ -65,17 +62,15 @@ Public Class UserConnTab
 
         Try
             If IO.File.Exists(My.Application.Info.DirectoryPath & UserConnTab.ColOrderDatPath) Then
-                Dim strColData As String
-                strColData = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & UserConnTab.ColOrderDatPath)
-                Return strColData
+                Return My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & UserConnTab.ColOrderDatPath)
             Else
                 Return ""
             End If
         Catch ex As UnauthorizedAccessException
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return ""
         Catch ex1 As IO.IOException
-            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return ""
         End Try
     End Function
@@ -102,7 +97,7 @@ Public Class UserConnTab
                 End With
             End If
         Catch ex As NullReferenceException
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -127,13 +122,13 @@ Public Class UserConnTab
                     blnCol = False
                     columns = sColDisplayValues.Split(CChar(","))
 
-                    For Each ColumnName As String In columns
-                        i = CInt(ColumnName.IndexOf("~", System.StringComparison.OrdinalIgnoreCase))
-                        strColName = Regex.Replace(ColumnName.Substring(0, i), "Name=", "")
-                        j = CInt(ColumnName.IndexOf("!", System.StringComparison.OrdinalIgnoreCase))
-                        strWidth = Regex.Replace(ColumnName.Substring(i, j - i), "~Width=", "")
-                        k = CInt(ColumnName.LastIndexOf("=", System.StringComparison.OrdinalIgnoreCase))
-                        strPos = Regex.Replace(ColumnName.Substring(k + 1, ColumnName.Length - (k + 1)), "!", "")
+                    For Each colEntry As String In columns
+                        i = colEntry.IndexOf("~", System.StringComparison.OrdinalIgnoreCase)
+                        strColName = Regex.Replace(colEntry.Substring(0, i), "Name=", "")
+                        j = colEntry.IndexOf("!", System.StringComparison.OrdinalIgnoreCase)
+                        strWidth = Regex.Replace(colEntry.Substring(i, j - i), "~Width=", "")
+                        k = colEntry.LastIndexOf("=", System.StringComparison.OrdinalIgnoreCase)
+                        strPos = Regex.Replace(colEntry.Substring(k + 1, colEntry.Length - (k + 1)), "!", "")
                         ' An empty name ends the loop, so any entries after it are ignored.
                         If String.IsNullOrEmpty(strColName) Then
 
@@ -148,7 +143,7 @@ Public Class UserConnTab
                 End If
             End If
         Catch ex3 As InvalidCastException
-            ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -156,24 +151,24 @@ Public Class UserConnTab
 
         Try
             If Not (dg.DataSource Is Nothing) Then
-                Dim colname As String = String.Empty
+                Dim sLayout As String = String.Empty
                 For Each Col As DataGridViewColumn In dg.Columns
                     ' Builds entries like "Name=SPID~Width=60!Index=0" joined by commas. Column
                     ' names must not contain ",", "~" or "!", or SetColInfo splits them wrongly.
-                    colname = colname & "Name=" & Col.Name.ToString & "~Width=" & Col.Width.ToString & "!" & "Index=" & Col.DisplayIndex.ToString & ","
+                    sLayout = sLayout & "Name=" & Col.Name.ToString & "~Width=" & Col.Width.ToString & "!" & "Index=" & Col.DisplayIndex.ToString & ","
                 Next
-                If colname.Length > 0 Then
+                If sLayout.Length > 0 Then
                     ' Drops the trailing comma.
-                    colname = colname.Substring(0, colname.Length - 1)
-                    sColDisplayValues = colname
+                    sLayout = sLayout.Substring(0, sLayout.Length - 1)
+                    sColDisplayValues = sLayout
                 End If
             End If
         Catch ex As InvalidOperationException
             Exit Sub
         Catch ex2 As InvalidCastException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex1 As Exception
-            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Finally
             ' Written in Finally, so the file is rewritten with the last known layout even when
             ' building a new one failed. The file is overwritten, not appended to.
@@ -365,10 +360,10 @@ Public Class UserConnTab
                         ' Some error condition occurred; notifiy the user.
                         Dim msg As String = String.Format _
                             ("An error occurred: {0}", e.Error.ToString)
-                        ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                        ErrHandler(e.Error, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Else
                         If e.Result Is Nothing Then
-                            WriteToErrorLog(e.Error.ToString & vbCrLf & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString() & vbCrLf & "User Connections")
+                            WriteToErrorLog(e.Error.ToString & vbCrLf & System.Reflection.MethodBase.GetCurrentMethod.Name & vbCrLf & "User Connections")
                             Return
                         End If
                         ' The command ran; everything succeeded.
@@ -380,13 +375,13 @@ Public Class UserConnTab
 
                 End If
             Catch ex As System.InvalidCastException
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex8 As System.Reflection.TargetInvocationException
-                ErrHandler(ex8, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex8, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex9 As ThreadAbortException
                 System.Threading.Thread.ResetAbort()
             Catch ex9 As Exception
-                ErrHandler(ex9, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex9, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
         Finally
             ForceGarbageCollection()
@@ -429,7 +424,7 @@ Public Class UserConnTab
             cboExpressions.DropDownItems.Add("Like")
             cboExpressions.DropDownItems.Add("Not Like")
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -438,7 +433,7 @@ Public Class UserConnTab
             Me.Controls.Add(Me.StatusStrip1)
             Me.Invalidate()
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -502,12 +497,12 @@ Public Class UserConnTab
 
             Catch ex1 As OutOfMemoryException
             Catch ex As InvalidOperationException
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch exSql As SqlException
                 GlobalSqlException = exSql
                 SetSQLMessage()
             Catch ex6 As Exception
-                ErrHandler(ex6, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex6, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
             Finally
 
@@ -539,7 +534,7 @@ Public Class UserConnTab
             End If
             Return Decimal.Parse(value, NumberStyles.Number, ci)
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Function
 
@@ -595,7 +590,7 @@ Public Class UserConnTab
             End If
 
             If MinsConnected.Length = 0 Or MinsConnected Is Nothing Then
-                MinsConnected = "0".ToString()
+                MinsConnected = "0"
             End If
 
             Dim cpuimp As Decimal = Nothing
@@ -603,10 +598,10 @@ Public Class UserConnTab
                 cpuimp = ParseDecimalInvariant(cpu)
             Catch ex2 As System.FormatException
                 cpuimp = Nothing
-                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex As System.ArgumentException
                 cpuimp = Nothing
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
 
             Dim memoryimp As Decimal = Nothing
@@ -614,10 +609,10 @@ Public Class UserConnTab
                 memoryimp = ParseDecimalInvariant(memory)
             Catch ex2 As System.FormatException
                 memoryimp = Nothing
-                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex As System.ArgumentException
                 memoryimp = Nothing
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
 
             Dim ioimp As Decimal = Nothing
@@ -625,10 +620,10 @@ Public Class UserConnTab
                 ioimp = ParseDecimalInvariant(io)
             Catch ex2 As System.FormatException
                 ioimp = Nothing
-                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex As System.ArgumentException
                 ioimp = Nothing
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
 
             Dim cachesizeimp As Decimal = Nothing
@@ -636,10 +631,10 @@ Public Class UserConnTab
                 cachesizeimp = ParseDecimalInvariant(pagecache)
             Catch ex2 As System.FormatException
                 cachesizeimp = Nothing
-                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex As System.ArgumentException
                 cachesizeimp = Nothing
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
 
             ' The counters are parsed a second time with "." as the decimal separator, and these
@@ -666,16 +661,13 @@ Public Class UserConnTab
 
             If cachesizeimp < Decimal.Zero Then cachesizeimp = Decimal.Zero
 
-            sRuc_Rating_Value = "0.0"
-
             sRuc_Rating_Value = Me.GenerateConsumedResources(CInt(MinsConnected), cpuimp, memoryimp, ioimp, cachesizeimp)
 
             If sRuc_Rating_Value Is Nothing OrElse sRuc_Rating_Value.Length = 0 OrElse Not Common.IsNumeric(sRuc_Rating_Value) Then
                 sRuc_Rating_Value = "0.0"
             End If
 
-            Dim strHTMLStart As String = String.Empty
-            strHTMLStart = "<!DOCTYPE HTML PUBLIC -//W3C//DTD HTML 4.01 Transitional//EN > "
+            Dim strHTMLStart As String = "<!DOCTYPE HTML PUBLIC -//W3C//DTD HTML 4.01 Transitional//EN > "
             strHTMLStart &= "<html>"
             strHTMLStart &= "<head>"
             strHTMLStart &= "<title>Resource Usage Cost</title>"
@@ -722,32 +714,32 @@ Public Class UserConnTab
                         "<b><font color='#0000A0'>SQL Code:</font></b><br>" & _
                         System.Net.WebUtility.HtmlEncode(Me.FindTheDamnSQLCode(spid_INT)) & "<br>" & _
                         "-----------------<br><br>" & _
-                        "<b><font color='#0000A0'>RUC Score:</font></b><br>Resource Usage Cost: " & sRuc_Rating_Value.ToString() & " " & Common.RUC_Scale(Rating_DBL) & _
+                        "<b><font color='#0000A0'>RUC Score:</font></b><br>Resource Usage Cost: " & sRuc_Rating_Value & " " & Common.RUC_Scale(Rating_DBL) & _
                         "<br><br>* RUC Rating Scale:<br>0.00 to 847.99 is low<br>848.00 to 1254.99 is moderate" & _
                         "<br>1255.00 to 2541.00 is high<br>2541.01 and greater is heavy</body></html>"
 
 
-            Dim strHTML1_2 As String = String.Empty
+            Dim strHTML As String = String.Empty
 
             If strHTMLStart Is Nothing OrElse strHTMLStart.Length = 0 OrElse StrHTMLEnd Is Nothing OrElse StrHTMLEnd.Length = 0 Then
                 StrHTMLEnd = "Error 155"
-                strHTML1_2 = strHTMLStart.ToString() & StrHTMLEnd.ToString()
+                strHTML = strHTMLStart & StrHTMLEnd
             Else
-                strHTML1_2 = strHTMLStart.ToString() & StrHTMLEnd.ToString()
+                strHTML = strHTMLStart & StrHTMLEnd
             End If
 
-            Return strHTML1_2.ToString()
+            Return strHTML
         Catch ex As OutOfMemoryException
         Catch ex1 As FormatException
-            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As FieldAccessException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As System.IO.FileNotFoundException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As NullReferenceException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As InvalidCastException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Function
 
@@ -805,7 +797,7 @@ Public Class UserConnTab
             ' separator.
             Return ResourceConsumed.ToString(CultureInfo.InvariantCulture)
         Catch ex As System.ArithmeticException
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return String.Empty
         End Try
     End Function
@@ -843,11 +835,11 @@ Public Class UserConnTab
 
         Catch exArg As ArgumentOutOfRangeException
             MessageBox.Show(exArg.ToString)
-            ErrHandler(exArg.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(exArg.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
             ' Handle other exceptions trapped by the handler.
-            ErrHandler(ex.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
 
     End Function
@@ -900,7 +892,7 @@ Public Class UserConnTab
             End If
 
             FilterSource()
-            Me.Text = sServer & "\User Connections (" & iDisplayedRowCount & ")".ToString
+            Me.Text = sServer & "\User Connections (" & iDisplayedRowCount & ")"
             If kDataGridView.RowCount > 0 Then
 
                 If blnCol Then
@@ -908,7 +900,7 @@ Public Class UserConnTab
                 End If
             End If
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -916,18 +908,15 @@ Public Class UserConnTab
     ''' The direction toggles on every click whichever column is clicked. Cdirection starts at "
     ''' asc", so the first click sorts descending; clicking CPU first gives "CPU  desc".
     ''' </summary>
-    Private Sub ucGrid_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles kDataGridView.ColumnHeaderMouseClick
+    Private Sub kDataGridView_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles kDataGridView.ColumnHeaderMouseClick
 
         ' Right-clicks do not change the sort.
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Exit Sub
         End If
 
-        Dim str As String
         Try
-            str = Cdirection
-
-            If String.Compare(str.Trim(), "asc", StringComparison.OrdinalIgnoreCase) = 0 Then
+            If String.Compare(Cdirection.Trim(), "asc", StringComparison.OrdinalIgnoreCase) = 0 Then
                 Cdirection = " desc"
 
             Else
@@ -942,9 +931,9 @@ Public Class UserConnTab
         Catch ex1 As NullReferenceException
             Exit Sub
         Catch ex2 As ArgumentOutOfRangeException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
 
     End Sub
@@ -987,9 +976,8 @@ Public Class UserConnTab
         End Try
     End Sub
 
-    Private Sub ucGrid_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles kDataGridView.DoubleClick
+    Private Sub kDataGridView_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles kDataGridView.DoubleClick
 
-        Dim fd As String
         Try
             If kDataGridView.DataSource Is Nothing Then
                 Exit Sub
@@ -1022,10 +1010,9 @@ Public Class UserConnTab
 
                 ' Each report overwrites tempbin\ruc.html under the application path, and the file
                 ' is then opened as a file URL.
-                My.Computer.FileSystem.WriteAllText(sAppPAth & "\tempbin\ruc.html", ConsumerStats(strSpid), False)
+                My.Computer.FileSystem.WriteAllText(sAppPath & "\tempbin\ruc.html", ConsumerStats(strSpid), False)
 
-                fd = "file:///" & sAppPAth & "\tempbin\ruc.html"
-                Common.ProcessOpen(fd)
+                Common.ProcessOpen("file:///" & sAppPath & "\tempbin\ruc.html")
 
             Else
                 Exit Sub
@@ -1036,21 +1023,21 @@ Public Class UserConnTab
         Catch ex1 As OutOfMemoryException
         Catch ex2 As InvalidOperationException
         Catch ex2 As ArgumentOutOfRangeException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As NullReferenceException
         Catch ex2 As System.IO.FileNotFoundException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex6 As Exception
-            ErrHandler(ex6, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex6, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
 
     End Sub
 
     ''' <summary>
-    ''' Records whether the press landed on a column header. ucGrid_DoubleClick reads the flag, so
+    ''' Records whether the press landed on a column header. kDataGridView_DoubleClick reads the flag, so
     ''' header double-clicks, which also sort, do not open a report.
     ''' </summary>
-    Private Sub ucGrid_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles kDataGridView.MouseDown
+    Private Sub kDataGridView_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles kDataGridView.MouseDown
 
         With kDataGridView
 
@@ -1071,9 +1058,9 @@ Public Class UserConnTab
                 Exit Sub
             Catch ex2 As ArgumentOutOfRangeException
                 MessageBox.Show(ex2.ToString)
-                ErrHandler(ex2.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex2.InnerException, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Catch ex As Exception
-                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+                ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
 
         End With
@@ -1084,7 +1071,7 @@ Public Class UserConnTab
     ''' A right-click on a cell or row header opens the kill menu, but only when at least one row is
     ''' selected.
     ''' </summary>
-    Private Sub DataGridView2_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles kDataGridView.MouseUp
+    Private Sub kDataGridView_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles kDataGridView.MouseUp
         Try
 
             If Not kDataGridView.DataSource Is Nothing Then
@@ -1110,9 +1097,9 @@ Public Class UserConnTab
         Catch ex As InvalidOperationException
         Catch ex1 As NullReferenceException
         Catch ex2 As ArgumentOutOfRangeException
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As Exception
-            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -1137,7 +1124,7 @@ Public Class UserConnTab
     End Sub
 
     ''' <summary>
-    ''' blnPaused keeps the pause state. ToolStripTrackBar1_ValueChanged and the scan's completion
+    ''' blnPaused keeps the pause state. ToolStripNum1_ValueChanged and the scan's completion
     ''' read it, so neither restarts scanning while paused.
     ''' </summary>
     Private Sub tbPause_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
@@ -1146,9 +1133,7 @@ Public Class UserConnTab
         If blnPaused = False Then
             tmrScan.Enabled = False
             blnPaused = Not tmrScan.Enabled
-            Dim imgRunning As Image
-            imgRunning = Image.FromFile(sAppPAth & "/images/servicerunning.ico")
-            tbPause.Image = imgRunning
+            tbPause.Image = Image.FromFile(sAppPath & "/images/servicerunning.ico")
             tbPause.ToolTipText = "Start"
             Me.TabText = Me.TabText.Trim()
             Me.Text = Me.TabText
@@ -1160,9 +1145,7 @@ Public Class UserConnTab
             blnPaused = Not tmrScan.Enabled
             tmrScan.Start()
 
-            Dim imgPaused As Image
-            imgPaused = Image.FromFile(sAppPAth & "/images/servicepaused.ico")
-            tbPause.Image = imgPaused
+            tbPause.Image = Image.FromFile(sAppPath & "/images/servicepaused.ico")
             tbPause.ToolTipText = "Pause"
             Me.Text = Me.TabText
             tbMessage.Text = "Please Wait..."
@@ -1257,7 +1240,7 @@ Public Class UserConnTab
         tabTextTitle = Me.TabText
     End Sub
 
-    Private Sub UserControl1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub UserConnTab_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.SuperTable.Locale = CultureInfo.InvariantCulture
         Me.kDataGridView.Text = "      All values are cumulative based on Minutes Connected"
         LoadStatusBar()
@@ -1317,7 +1300,7 @@ Public Class UserConnTab
     ''' The timer is disabled while the interval changes and re-enabled only when not paused; for
     ''' example, 10 gives 10000 ms.
     ''' </summary>
-    Private Sub ToolStripTrackBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
+    Private Sub ToolStripNum1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripNum1.ValueChanged
 
         tmrScan.Enabled = False
         tmrScan.Interval = ToolStripNum1.Value * 1000
@@ -1350,7 +1333,7 @@ Public Class UserConnTab
                 Not String.IsNullOrEmpty(strExpress) Then
 
                 ' Lowercased to match "Like" and "Not Like" from cboExpressions.
-                Dim str As String = strExpress.ToString().ToLowerInvariant()
+                Dim str As String = strExpress.ToLowerInvariant()
 
                 If str = "=" Then
                     sFilter = String.Concat(colHeaderName, " = '", txtFilterOn.Text.Trim(), "'")
@@ -1415,7 +1398,7 @@ Public Class UserConnTab
         Catch ex12 As IndexOutOfRangeException
             GridBindingSource.RemoveFilter()
         Catch ex As Exception
-            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString())
+            ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -1470,7 +1453,7 @@ Public Class UserConnTab
                    "Connection Timeout. Waiting on Response...")
                 Else
                     Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), _
-                    errorText.ToString())
+                    errorText)
                 End If
             Case Is > 50
                 If errorText Like "*Timeout* expired*" Then
@@ -1478,7 +1461,7 @@ Public Class UserConnTab
                    "Connection Timeout. Waiting on Response...")
                 Else
                     Invoke(New DisplayStatusDelegate(AddressOf DisplayStatus), _
-                   Mid(errorText.ToString(), 1, 50) & "...")
+                   Mid(errorText, 1, 50) & "...")
                 End If
 
         End Select
