@@ -128,7 +128,7 @@ Module ClipboardSupport
             Clipboard.Clear()
 
             'save to clipboard as data object object!
-            Clipboard.SetDataObject(DirectCast(SaveAsSupport.DGVToColumnAligned(dg), Object))
+            Clipboard.SetDataObject(SaveAsSupport.DGVToColumnAligned(dg))
 
             'tell the user the copy worked
             If Err.Number = 0 Then MsgBox(STR_ResultsCopiedToClipboard, MsgBoxStyle.Information, System.Reflection.MethodBase.GetCurrentMethod.Name)
@@ -161,7 +161,7 @@ Module ClipboardSupport
             Clipboard.Clear()
 
             'save to clipboard as data object object!
-            Clipboard.SetDataObject(DirectCast(GridToClipboardDelimiter(dg, del), Object))
+            Clipboard.SetDataObject(GridToClipboardDelimiter(dg, del))
 
             'tell the user the copy worked
             If Err.Number = 0 Then MsgBox(STR_ResultsCopiedToClipboard, MsgBoxStyle.Information, System.Reflection.MethodBase.GetCurrentMethod.Name)

@@ -43,18 +43,18 @@ Module SaveAsSupport
                 ' letter case, is left out either way.
                 If del.Equals(",") Then
                     If iFirstColumn = 1 Then
-                        sbHDR.Append(("""" + clsColumn.ColumnName.ToString() + """" & del))
+                        sbHDR.Append(("""" + clsColumn.ColumnName + """" & del))
                     Else
-                        If String.Compare(clsColumn.ColumnName.ToString(), "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
-                            sbHDR.Append(("""" + clsColumn.ColumnName.ToString() + """" & del))
+                        If String.Compare(clsColumn.ColumnName, "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
+                            sbHDR.Append(("""" + clsColumn.ColumnName + """" & del))
                         End If
                     End If
                 Else
                     If iFirstColumn = 1 Then
-                        sbHDR.Append((clsColumn.ColumnName.ToString() + del))
+                        sbHDR.Append((clsColumn.ColumnName + del))
                     Else
-                        If String.Compare(clsColumn.ColumnName.ToString(), "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
-                            sbHDR.Append((clsColumn.ColumnName.ToString() + del))
+                        If String.Compare(clsColumn.ColumnName, "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
+                            sbHDR.Append((clsColumn.ColumnName + del))
                         End If
                     End If
                 End If
@@ -73,7 +73,7 @@ Module SaveAsSupport
                         If iFirstColumn = 1 Then
                             sbDATA.Append(("""" + clsRows(clsColumn).ToString().Replace("""", """""") + """" & del))
                         Else
-                            If String.Compare(clsColumn.ColumnName.ToString(), "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
+                            If String.Compare(clsColumn.ColumnName, "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
                                 sbDATA.Append(("""" + clsRows(clsColumn).ToString().Replace("""", """""") + """" & del))
                             End If
                         End If
@@ -81,7 +81,7 @@ Module SaveAsSupport
                         If iFirstColumn = 1 Then
                             sbDATA.Append((clsRows(clsColumn).ToString() & del))
                         Else
-                            If String.Compare(clsColumn.ColumnName.ToString(), "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
+                            If String.Compare(clsColumn.ColumnName, "Source", StringComparison.OrdinalIgnoreCase) = 0 = False Then
                                 sbDATA.Append((clsRows(clsColumn).ToString() & del))
                             End If
                         End If
@@ -148,7 +148,7 @@ Module SaveAsSupport
                 End If
                 ' False overwrites the chosen file. The dialog has already asked before
                 ' overwriting.
-                My.Computer.FileSystem.WriteAllText(strFileName.ToString, DGVToColumnAligned(dg), False)
+                My.Computer.FileSystem.WriteAllText(strFileName, DGVToColumnAligned(dg), False)
                 If Err.Number = 0 Then
                     MessageBox.Show("Data has been saved to: " & strFileName, "Save Data As", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
@@ -199,11 +199,11 @@ Module SaveAsSupport
                     If SaveAsDialog.FileName.Length > 0 Then
 
                         fi = New FileInfo(SaveAsDialog.FileName)
-                        strFilePath = fi.Directory.FullName.ToString
+                        strFilePath = fi.Directory.FullName
                         ' Drops the last four characters to remove ".xml", so "data.xml"
                         ' yields "data". The schema file is built from that base name plus the
                         ' schema suffix, in the same folder.
-                        strFileName = Left(fi.Name.ToString, fi.Name.Length - 4)
+                        strFileName = Left(fi.Name, fi.Name.Length - 4)
 
                         If Not fi Is Nothing Then fi = Nothing
                         If Not SaveAsDialog Is Nothing Then SaveAsDialog.Dispose()
@@ -359,7 +359,6 @@ Module SaveAsSupport
         Dim iColWidth As Integer = 0
         Dim nCellLen As Integer = 0
         Dim nPadLen As Integer = 0
-        Dim strDast As String = ""
         Dim sbData As New StringBuilder
         ' The cast sits outside the Try, so a source that is not a DataTable throws to the
         ' caller rather than to the handlers below.
@@ -371,7 +370,7 @@ Module SaveAsSupport
                 ' widest value 4, the header is "Id" and five spaces, and the separator is six
                 ' dashes and a space. Value "12" is padded by 7 - 2 = 5 spaces, so all three
                 ' are 7 wide.
-                sbHDR.Append(Column.ColumnName.ToString & Space(iColWidth + 1))
+                sbHDR.Append(Column.ColumnName & Space(iColWidth + 1))
             Next
             ' Trim drops the last column's padding on the header line only.
             strHeader = sbHDR.ToString.Trim & vbCrLf
@@ -393,7 +392,6 @@ Module SaveAsSupport
                     iColWidth = GetColumnMaxWidth(dt, column.Ordinal) + 1
                     nPadLen = (column.ColumnName.Length + iColWidth) - (nCellLen)
                     If nPadLen < 0 Then nPadLen = 0
-                    strDast = drow(column).ToString & Space(nPadLen)
                     sbData.Append(drow(column).ToString & Space(nPadLen))
                     My.Application.DoEvents()
                 Next column
@@ -401,8 +399,7 @@ Module SaveAsSupport
                 sbData.Length = 0
             Next drow
             sbHDR.Append(vbNewLine)
-            Dim strRowData As String = sbHDR.ToString
-            strResults = strHeader & strRowData
+            strResults = strHeader & sbHDR.ToString
             sbHDR = Nothing
             sbData = Nothing
             Return strResults

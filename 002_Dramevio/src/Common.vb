@@ -23,7 +23,7 @@ Module Common
     Friend OverrideRefreshVal As Integer = 3
     Friend dtErrorTable As New DataTable
     Public iGlobalTimeOut As Integer = 10
-    Public SrvConfigPath As String = My.Application.Info.DirectoryPath.ToString & "\c7f\srvs.dat"
+    Public SrvConfigPath As String = My.Application.Info.DirectoryPath & "\c7f\srvs.dat"
 
     Friend sDelimiter As String = ","
     Friend htTrapFilter As New Hashtable
@@ -225,7 +225,7 @@ Module Common
         End If
     End Function
 
-    Friend Sub RestTimeStamps(ByRef startDT As DateTime, ByRef endDT As DateTime)
+    Friend Sub ResetTimeStamps(ByRef startDT As DateTime, ByRef endDT As DateTime)
         startDT = DateTime.Now
         endDT = DateTime.Now
     End Sub
@@ -257,8 +257,6 @@ Module Common
                 End If
                 Return False
             End If
-
-            strServers = ""
 
             strServers = srInFile.ReadLine
 
@@ -300,7 +298,7 @@ Module Common
             Dim fi As System.IO.FileInfo
             fi = New System.IO.FileInfo(path)
 
-            strExtention = fi.Extension.ToString
+            strExtention = fi.Extension
             fi = Nothing
             Select Case LCase(strExtention)
                 Case ".html"
@@ -367,7 +365,7 @@ Module Common
         PlanCacheScript = ReadSQLScript("PlanCache.sql", "srv")
     End Sub
 
-    Friend sAppPAth As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+    Friend sAppPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
     ''' <summary>
     ''' Returns the file text, or an empty string when the file is missing (after a message box) or
@@ -377,7 +375,7 @@ Module Common
         Dim strScriptPath As String = String.Empty
         Dim sQueryText As String = String.Empty
         Try
-            strScriptPath = sAppPAth & "\Scripts\" & "\" & n & "\" & fiName
+            strScriptPath = sAppPath & "\Scripts\" & "\" & n & "\" & fiName
 
             If File.Exists(strScriptPath) Then
                 Dim srScriptFile As StreamReader = New StreamReader(strScriptPath)
@@ -393,7 +391,7 @@ Module Common
                 Return sQueryText
             End If
         Catch ex As FileNotFoundException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return sQueryText
         End Try
     End Function
@@ -493,11 +491,11 @@ Module Common
                     Return durResult
             End Select
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex1 As System.AccessViolationException
-            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As System.IO.IOException
-            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Function 'Duration
 
@@ -528,7 +526,7 @@ Module Common
                     sRUCs = "(Heavy)"
                 Case Else
             End Select
-            Return sRUCs.ToString
+            Return sRUCs
         Catch ex As System.DivideByZeroException
             Return "0"
         End Try
@@ -611,57 +609,57 @@ Module Common
                 Case 170
                     MessageBox.Show(expE.Message, "Script Error 170", MessageBoxButtons.OK, MessageBoxIcon.Stop, MessageBoxDefaultButton.Button1, GetMessageBoxOptions)
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 911
                     MessageBox.Show(expE.Message, "Script Error 911", MessageBoxButtons.OK, MessageBoxIcon.Stop, MessageBoxDefaultButton.Button1, GetMessageBoxOptions)
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 233
                     ErrCode = 233
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 446
                     ' Nothing in this module clears err446. After the first 446 error is logged,
                     ' later ones return Nothing without logging.
                     If Not err446 Then
-                        mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                        mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                         err446 = True
                     End If
                     Return Nothing
 
                 Case 15009
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 18456
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 53
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 17142
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Case Else
                     ErrCode = 170
 
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
             End Select
 
         Catch exe1 As InvalidOperationException
-            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
 
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Finally
             If Not myAdaper Is Nothing Then
@@ -763,56 +761,56 @@ Module Common
                 Case 170
                     MessageBox.Show(expE.Message, "Script Error 170", MessageBoxButtons.OK, MessageBoxIcon.Stop, MessageBoxDefaultButton.Button1, GetMessageBoxOptions)
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 911
                     MessageBox.Show(expE.Message, "Script Error 911", MessageBoxButtons.OK, MessageBoxIcon.Stop, MessageBoxDefaultButton.Button1, GetMessageBoxOptions)
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 233
                     ErrCode = 233
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 446
                     If Not err446 Then
-                        mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                        mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                         err446 = True
                     End If
                     Return Nothing
 
                 Case 15009
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 18456
                     ErrCode = 170
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 53
 
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
 
                 Case 17142
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Case Else
                     ErrCode = 170
 
-                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                    mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                     Return Nothing
             End Select
 
         Catch exe1 As InvalidOperationException
-            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(exe1, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
 
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
         End Try
     End Function
@@ -918,12 +916,12 @@ Module Common
                 Process.Start(SavePath)
             End If
         Catch ex1 As System.IO.FileNotFoundException
-            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex2 As System.IO.IOException
-            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
         Catch ex3 As System.ComponentModel.Win32Exception
             ' No program opens the file (no browser on the machine); the report stays in tempbin.
-            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -972,7 +970,7 @@ Module Common
                     End If
             End Select
         Catch ex As System.DivideByZeroException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return 0
         End Try
     End Function
@@ -1014,15 +1012,15 @@ Module Common
             If IsNumeric(holderString) And CInt(holderString) > 0 Then
                 numericVal = CInt(holderString)
             End If
-            Return CInt(numericVal)
+            Return numericVal
         Catch ex As System.DivideByZeroException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return 0
         Catch ex1 As System.IndexOutOfRangeException
-            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
         Catch ex3 As Exception
-            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return 0
         End Try
     End Function
@@ -1055,7 +1053,7 @@ Module Common
             End If
             Return retVal.Trim
         Catch ex As IndexOutOfRangeException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
     End Function
 
@@ -1098,7 +1096,7 @@ Module Common
 
             Return rowsCount
         Catch ex As NullReferenceException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return String.Empty
 
         Finally
@@ -1155,19 +1153,19 @@ Module Common
             End If
 
         Catch ex As ArgumentException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return -1
 
         Catch ex1 As NullReferenceException
-            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex1, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return -1
 
         Catch ex2 As AccessViolationException
-            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex2, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return -1
 
         Catch ex3 As Exception
-            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex3, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return -1
 
         Finally
@@ -1352,7 +1350,7 @@ Module Common
         Catch expE As System.Data.SqlClient.SqlException
             GlobalSqlException = expE
             If Not GlobalSqlException Is Nothing Then
-                mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+                mxErrorHandler.ErrHandler(expE, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 GlobalSqlException = Nothing
                 Return Nothing
             Else
@@ -1360,7 +1358,7 @@ Module Common
             End If
 
         Catch ex As Exception
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return Nothing
         End Try
     End Function

@@ -19,9 +19,9 @@ Module SaveDataGridToHTML
     ''' </summary>
     Friend Sub SaveDataGridContentsToHTMLNew(ByVal dt As DataTable, ByVal fn As String, ByVal reportname As String, ByVal Show As Boolean, ByVal iStyle As Short)
 
-        If dt Is Nothing Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
-        If fn = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
-        If reportname = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name.ToString, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
+        If dt Is Nothing Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
+        If fn = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
+        If reportname = vbNullString Then MessageBox.Show("Input Param is Null " & System.Reflection.MethodBase.GetCurrentMethod.Name, "Null Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, GetMessageBoxOptions()) : Exit Sub
 
         Dim fs As FileStream = Nothing
         Dim w As StreamWriter = Nothing
@@ -31,7 +31,7 @@ Module SaveDataGridToHTML
             ' name cannot hold a colon. For example, "report 12:30.htm" becomes "report 1230.htm".
             fn = Regex.Replace(fn, ":", "")
 
-            fs = New FileStream(sAppPAth & "\tempbin\" & fn, FileMode.Create)
+            fs = New FileStream(sAppPath & "\tempbin\" & fn, FileMode.Create)
             w = New StreamWriter(fs)
 
             w.AutoFlush = True
@@ -45,15 +45,14 @@ Module SaveDataGridToHTML
 
             If Show Then
                 ' This must point at the same path the file was written to above.
-                Dim newFN As String = "file:///" & sAppPAth & "\tempbin\" & fn
-                ProcessOpen(newFN)
+                ProcessOpen("file:///" & sAppPath & "\tempbin\" & fn)
             End If
 
         Catch ex As FileLoadException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Catch ex As IOException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Finally
             ' Closing again after the Close calls above does nothing; after an error it frees the file.
@@ -112,7 +111,7 @@ Module SaveDataGridToHTML
             Return sBuilder.ToString()
 
         Catch ex As IOException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return String.Empty
         End Try
 
@@ -152,7 +151,6 @@ Module SaveDataGridToHTML
             For Each dr In dt.Rows
                 sBuilder.Append("<tr>")
                 For Each col In dt.Columns
-                    sVal = String.Empty
                     sVal = dr(col).ToString
 
                     ' An empty value, which includes DBNull because it converts to "", is shown as
@@ -177,7 +175,7 @@ Module SaveDataGridToHTML
             Return sBuilder.ToString
 
         Catch ex As IOException
-            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name.ToString)
+            mxErrorHandler.ErrHandler(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Return String.Empty
         End Try
 

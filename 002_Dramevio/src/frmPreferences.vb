@@ -54,7 +54,7 @@ Public Class frmPreferences
                 ' With the global default on, each monitor is stored as "5" whatever its box
                 ' holds, but CheckValue still runs on the box text first.
                 If chkGlobalDefault.CheckState = CheckState.Checked Then
-                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "AM", CStr(5))
+                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "AM", "5")
                 Else
                     My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "AM", txtAM.Text)
                 End If
@@ -66,7 +66,7 @@ Public Class frmPreferences
                 Exit Sub
             Else
                 If chkGlobalDefault.CheckState = CheckState.Checked Then
-                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "CPU", CStr(5))
+                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "CPU", "5")
                 Else
                     My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "CPU", txtCPU.Text)
                 End If
@@ -79,7 +79,7 @@ Public Class frmPreferences
                 Exit Sub
             Else
                 If chkGlobalDefault.CheckState = CheckState.Checked Then
-                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "UC", CStr(5))
+                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "UC", "5")
                 Else
                     My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "UC", txtUC.Text)
                 End If
@@ -92,7 +92,7 @@ Public Class frmPreferences
                 Exit Sub
             Else
                 If chkGlobalDefault.CheckState = CheckState.Checked Then
-                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "DA", CStr(5))
+                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "DA", "5")
                 Else
                     My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "DA", txtDA.Text)
                 End If
@@ -104,7 +104,7 @@ Public Class frmPreferences
                 Exit Sub
             Else
                 If chkGlobalDefault.CheckState = CheckState.Checked Then
-                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "BG", CStr(5))
+                    My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "BG", "5")
                 Else
                     My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\AlveDex\SQL SPY 6\options", "BG", txtBG.Text)
                 End If
@@ -409,11 +409,11 @@ Public Class frmPreferences
                     sTmp = sr.ReadLine
                     If IsDBNull(sTmp) OrElse sTmp Is Nothing Then
                         sTmp = "cat rack"
-                        htWlist.Add(ndx, sTmp.ToString.Trim)
+                        htWlist.Add(ndx, sTmp.Trim)
                     Else
                         If Not sTmp Is Nothing AndAlso sTmp.Length > 0 Then
                             ' Keys follow the loop counter, so a blank line leaves its key unused.
-                            htWlist.Add(ndx, sTmp.ToString.Trim)
+                            htWlist.Add(ndx, sTmp.Trim)
                         End If
                     End If
                     ndx += 1
